@@ -162,7 +162,7 @@ Partial Public Class frmMain
 
             .RtsEnable = True
 
-            .ReceivedBytesThreshold = 1
+            If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = 1
             .Encoding = System.Text.Encoding.ASCII
             .BaudRate = Integer.Parse(cboBaud.Text)
 

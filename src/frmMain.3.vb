@@ -28,7 +28,8 @@ Partial Public Class frmMain
         ' the saved file.
         With SP
             .RtsEnable = General.ComSettings.RTSEnable
-            .ReceivedBytesThreshold = General.ComSettings.ReceivedBytesThreshold
+            ' Mono does not implement ReceivedBytesThreshold (it throws NotImplementedException).
+            If Type.GetType("Mono.Runtime") Is Nothing Then .ReceivedBytesThreshold = General.ComSettings.ReceivedBytesThreshold
             .Encoding = Encoding.ASCII
             .ReadTimeout = General.ComSettings.ReadTimeout
         End With
