@@ -611,6 +611,11 @@ EndZero:
         reader.Close()
         reader = Nothing
         ser = Nothing
+        ' The serializer adds the known points to the copy that the Points getter hands out, so
+        ' they are read from the file and given to the Points setter here.
+        Dim doc As New Xml.XmlDocument : doc.Load(FullPathFileName)
+        Dim pts As Xml.XmlNode = doc.DocumentElement("Points")
+        If pts IsNot Nothing Then fcpy.Points = CType(New XmlSerializer(GetType(List(Of SCords)), New XmlRootAttribute("Points")).Deserialize(New Xml.XmlNodeReader(pts)), List(Of SCords))
         CopyFrom(fcpy)
         fcpy.ClearSetups()
         fcpy.ClearKnownPoints()
