@@ -247,7 +247,7 @@ Partial Public Class frmMain
                 SP.Open()
             Catch ex As Exception
                 MsgBox("Ελέγξτε τις ρυθμίσεις σας.", MsgBoxStyle.Exclamation, "Η θύρα δεν βρέθηκε.")
-                TabPage3.Focus()
+                TabControl1.SelectedTab = TabPage3
                 Exit Sub
             End Try
 
