@@ -530,6 +530,36 @@ Partial Public Class frmMain
 
     End Sub
 
+    ''' <summary>
+    ''' SerialPort raises this on a worker thread, so the controls are reached through Invoke. Only
+    ''' a download that waits in frmCancel is read: the dialog closes and the instrument's lines go
+    ''' into TSReader until the port is closed; the ReadTimeout lets the loop see that.
+    ''' </summary>
+    Private Sub SP_DATA_RECEIVED(ByVal sender As Object, ByVal e As SerialDataReceivedEventArgs) Handles SP.DataReceived
+        If Not ALLOW_RECEIVING Then Exit Sub
+        ' Cleared at once, so the events that follow leave the reading to this one.
+        ALLOW_RECEIVING = False
+        Me.Invoke(New MethodInvoker(AddressOf CloseTheForm))
+        Me.Invoke(New Action(Of Control, Boolean)(AddressOf ControlTurnVisibility), btnStopReceiving, True)
+        Me.Invoke(New Action(Of Control, Boolean)(AddressOf ControlTurnEnabled), Button1, False)
+
+        Dim line As String
+        While SP.IsOpen
+            Try
+                line = SP.ReadLine().TrimEnd(ControlChars.Cr)
+            Catch ex As TimeoutException
+                Continue While
+            Catch ex As Exception
+                ' The port was closed by btnStopReceiving.
+                Exit While
+            End Try
+            If line.Trim = "" Then Continue While
+            TSReader.Add(line)
+            Counter += 1
+            Me.Invoke(New Action(Of Control, String)(AddressOf UpdateCounter), lblProccess, "Ελήφθησαν " & Counter & " γραμμές . . .")
+        End While
+    End Sub
+
 #End Region
 
 #Region "PRIVATE METHODS"
