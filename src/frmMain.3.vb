@@ -560,6 +560,57 @@ Partial Public Class frmMain
         End While
     End Sub
 
+    Private Sub Button_SEND_FILE_TO_TS(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button4.Click
+        If Not LoadAndValidatePointFile(txtFileName2Send.Text) OrElse Points.Count = 0 Then
+            MsgBox("Το αρχείο δεν είναι έγκυρο αρχείο συντεταγμένων (Code,X,Y,H)." & vbCrLf & "Δεν στάλθηκαν δεδομένα.", MsgBoxStyle.Exclamation, "Προσοχή.")
+            Exit Sub
+        End If
+
+        ReadPortSettings()
+        If SP.IsOpen Then SP.Close()
+        Try
+            SP.Open()
+        Catch ex As Exception
+            MsgBox("Ελέγξτε τις ρυθμίσεις σας.", MsgBoxStyle.Exclamation, "Η θύρα δεν βρέθηκε.")
+            TabControl1.SelectedTab = TabPage3
+            Exit Sub
+        End Try
+
+        STOPSENDINGPRESSED = False
+        Button4.Enabled = False
+        btnStopSendingData.Visible = True
+        PbarSend.Maximum = Points.Count
+        PbarSend.Value = 0
+        Dim sent As Integer = 0
+        ' One "Code,X,Y,H" line a point. DoEvents keeps the window answering, so that
+        ' btnStopSendingData can stop the sending after the current point.
+        For Each p As Cord In Points
+            If STOPSENDINGPRESSED Then Exit For
+            SP.Write(p.ToString & vbCrLf)
+            sent += 1
+            PbarSend.Value = sent
+            LBLSENDINFO.Text = "Στάλθηκαν " & sent & " από " & Points.Count & " σημεία."
+            Application.DoEvents()
+        Next
+        SP.Close()
+        btnStopSendingData.Visible = False
+        Button4.Enabled = True
+        MsgBox("Στάλθηκαν " & sent & " σημεία στο όργανο.", MsgBoxStyle.Information, "Αποστολή δεδομένων")
+    End Sub
+
+    Private Sub Button_STOP_SENDING_DATA(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnStopSendingData.Click
+        STOPSENDINGPRESSED = True
+    End Sub
+
+    Private Sub Button_PREVIEW_FILE_TO_SEND(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonPreviewFile.Click
+        If Not LoadAndValidatePointFile(txtFileName2Send.Text) Then
+            MsgBox("Το αρχείο δεν είναι έγκυρο αρχείο συντεταγμένων (Code,X,Y,H).", MsgBoxStyle.Exclamation, "Προσοχή.")
+            Exit Sub
+        End If
+        SF.txtPreview.Lines = Points.ConvertAll(Function(p) p.ToString).ToArray
+        SF.Show()
+    End Sub
+
 #End Region
 
 #Region "PRIVATE METHODS"
