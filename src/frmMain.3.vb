@@ -611,6 +611,78 @@ Partial Public Class frmMain
         SF.Show()
     End Sub
 
+    Private Sub Button_BROWSE_CONVERT_SOURCE(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBrowse4Source.Click
+        If cmbConvertFileFormat.SelectedIndex = 0 Then
+            OFD.Filter = "Αρχεία συντεταγμένων (*.seq,*.txt) |*.seq;*.txt|Όλα τα αρχεία (*.*) |*.*"
+        Else
+            OFD.Filter = "Αρχεία μετρήσεων ΕΞΑΡΤΗΣΗ 4 (*.txm) |*.txm|Όλα τα αρχεία (*.*) |*.*"
+        End If
+        OFD.Title = "Επιλογή αρχείου προέλευσης"
+        If OFD.ShowDialog = Windows.Forms.DialogResult.OK Then
+            txtConvertSourceFile.Text = OFD.FileName
+        End If
+    End Sub
+
+    Private Sub Button_BROWSE_CONVERT_TARGET(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnBrowse4Target.Click
+        SFD.Filter = "Αρχεία κειμένου (*.txt) |*.txt|Όλα τα αρχεία (*.*) |*.*"
+        SFD.Title = "Επιλογή αρχείου εξόδου"
+        If SFD.ShowDialog = Windows.Forms.DialogResult.OK Then
+            txtConvertOutputFile.Text = SFD.FileName
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reads the source with the reader of the chosen format and writes the same records one a
+    ''' line with the chosen separator: coordinates as Code, X, Y, H; measurements in the .txm
+    ''' column order.
+    ''' </summary>
+    Private Sub Button_CONVERT_FILE(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button10.Click
+        If Not ValidateFullPathName(txtConvertOutputFile.Text) Then
+            MsgBox("Αδύνατη η αποθήκευση στη διαδρομή " & vbNewLine & txtConvertOutputFile.Text, MsgBoxStyle.Critical, "Χωρίς πρόσβαση")
+            Exit Sub
+        End If
+        Dim sep As String
+        Select Case cmbSeperator.Text
+            Case "Κενό" : sep = " "
+            Case "Tab" : sep = vbTab
+            Case "Άλλο" : sep = txtOtherSep.Text
+            Case Else : sep = cmbSeperator.Text
+        End Select
+        Dim n = Function(v As Double) v.ToString(Globalization.CultureInfo.InvariantCulture)
+
+        Dim rows As New List(Of String)
+        Try
+            If cmbConvertFileFormat.SelectedIndex = 0 Then
+                Dim pts As List(Of SCords) = Read.CordsFromSEQ(txtConvertSourceFile.Text)
+                If pts Is Nothing Then Throw New FileNotFoundException("Το αρχείο δεν βρέθηκε.")
+                For Each p As SCords In pts
+                    rows.Add(String.Join(sep, p.Code, n(p.X), n(p.Y), n(p.Z)))
+                Next
+            Else
+                Dim setups As List(Of InstrumentSetup) = Read.MeasurementsFromXRTCRaw(txtConvertSourceFile.Text)
+                If setups Is Nothing Then Throw New FileNotFoundException("Το αρχείο δεν βρέθηκε.")
+                For Each s As InstrumentSetup In setups
+                    For Each m As Measurement In s.Measurements
+                        rows.Add(String.Join(sep, m.Code, s.NeededStationCode, s.NeededOrientationCode, n(m.TargetHeight), n(m.HorizontalReading), n(m.VerticalAngle), n(m.SlopeDistance), n(s.InstrumentHeight)))
+                    Next
+                Next
+            End If
+        Catch ex As Exception
+            MsgBox("Η μετατροπή δεν πραγματοποιήθηκε:" & vbCrLf & ex.Message, MsgBoxStyle.Critical, "Μη έγκυρο αρχείο")
+            Exit Sub
+        End Try
+
+        pbConvert.Maximum = rows.Count
+        pbConvert.Value = 0
+        Dim SB As New Text.StringBuilder
+        For Each r As String In rows
+            SB.AppendLine(r)
+            pbConvert.Value += 1
+        Next
+        My.Computer.FileSystem.WriteAllText(txtConvertOutputFile.Text, SB.ToString, False, Encoding.ASCII)
+        MsgBox("Μετατράπηκαν " & rows.Count & " εγγραφές.", MsgBoxStyle.Information, "Επιτυχής εκτέλεση")
+    End Sub
+
 #End Region
 
 #Region "PRIVATE METHODS"
