@@ -15,7 +15,9 @@ Partial Public Class frmMain
             AskToClose()
         Else
             SF.Close()
-            Application.Exit()
+            ' When Application.Exit raised this closing, calling it again is left out: Mono's
+            ' Application.Exit would raise it once more, without end.
+            If e.CloseReason <> CloseReason.ApplicationExitCall Then Application.Exit()
         End If
     End Sub
 
