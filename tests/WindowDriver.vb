@@ -95,8 +95,7 @@ Friend Class WindowDriver
         stopping = True
         watcher.Join()
         Form.SP.Close()
-        Form.Hide()
-        Form.Dispose()
+        If Not Form.IsDisposed Then Form.Hide() : Form.Dispose()
         Application.DoEvents()
     End Sub
 End Class

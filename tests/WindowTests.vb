@@ -283,6 +283,11 @@ Public Class WindowTests
             Assert.Equal(2, w.Messages.Where(Function(m) m.Contains("Θέλετε σίγουρα να εγκαταλείψετε το λογισμικό;")).Count)
             Assert.True(w.Form.Visible)
             Assert.False(w.Form.IsDisposed)
+
+            w.Answer = DialogResult.Yes
+            w.Form.Button2.PerformClick()
+            Assert.Equal(3, w.Messages.Count)
+            Assert.True(w.Form.IsDisposed)
         End Using
     End Sub
 End Class
