@@ -1,6 +1,5 @@
 Imports System.Globalization
 Imports System.IO
-Imports System.Xml.Serialization
 
 ''' <summary>
 ''' One point as the instrument sends it and the "Code,X,Y,H" files hold it: comma-separated
@@ -39,15 +38,7 @@ Public Class CordList
         Return True
     End Function
     Public Function SaveXML(ByVal FullPathFileName As String) As Boolean
-        Try
-            Using fs As New FileStream(FullPathFileName, FileMode.Create)
-                Dim ser As New XmlSerializer(GetType(CordList))
-                ser.Serialize(fs, Me)
-            End Using
-        Catch ex As Exception
-            Return False
-        End Try
-        Return True
+        Return SaveObjectAsXML(Me, FullPathFileName)
     End Function
 End Class
 

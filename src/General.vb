@@ -45,5 +45,20 @@ Module General
         Return True
     End Function
 
+    ''' <summary>
+    ''' Writes the object as XML (CordList, MySerialPort).
+    ''' </summary>
+    ''' <returns>False when the file cannot be written</returns>
+    Public Function SaveObjectAsXML(ByVal o As Object, ByVal FullPathFileName As String) As Boolean
+        Try
+            Using fs As New IO.FileStream(FullPathFileName, IO.FileMode.Create)
+                Dim ser As New Xml.Serialization.XmlSerializer(o.GetType)
+                ser.Serialize(fs, o)
+            End Using
+        Catch ex As Exception
+            Return False
+        End Try
+        Return True
+    End Function
 
 End Module

@@ -37,14 +37,6 @@ Public Class MySerialPort
         Return True
     End Function
     Public Function SaveXML(ByVal FullPathFileName As String) As Boolean
-        Try
-            Using fs As New FileStream(FullPathFileName, FileMode.Create)
-                Dim ser As New XmlSerializer(GetType(MySerialPort))
-                ser.Serialize(fs, Me)
-            End Using
-        Catch ex As Exception
-            Return False
-        End Try
-        Return True
+        Return SaveObjectAsXML(Me, FullPathFileName)
     End Function
 End Class
