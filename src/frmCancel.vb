@@ -29,7 +29,7 @@ Partial Public Class frmCancel
         'btnStopReceiving
         '
         Me.btnStopReceiving.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.btnStopReceiving.Location = New System.Drawing.Point(112, 65)
+        Me.btnStopReceiving.Location = New System.Drawing.Point(112, 62)
         Me.btnStopReceiving.Name = "btnStopReceiving"
         Me.btnStopReceiving.Size = New System.Drawing.Size(100, 28)
         Me.btnStopReceiving.TabIndex = 1
@@ -38,7 +38,7 @@ Partial Public Class frmCancel
         'frmCancel
         '
         Me.CancelButton = Me.btnStopReceiving
-        Me.ClientSize = New System.Drawing.Size(324, 105)
+        Me.ClientSize = New System.Drawing.Size(324, 120)
         Me.ControlBox = False
         Me.Controls.Add(Me.lblWaiting)
         Me.Controls.Add(Me.btnStopReceiving)
