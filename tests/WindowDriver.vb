@@ -75,6 +75,8 @@ Friend Class WindowDriver
                                          instrument.Send(file)
                                          WaitFor(Function() Form.SP.BytesToRead > 0, "the instrument's bytes")
                                          RaiseDataReceived()
+                                         ' Reached at once when nothing handles the event.
+                                         WaitFor(Function() Not Application.OpenForms.OfType(Of frmCancel).Any(Function(d) d.Visible), "the waiting dialog to close")
                                      Catch ex As Exception
                                          ' The dialog is cancelled so that Button1's handler returns and the test fails.
                                          failure = ex
