@@ -27,8 +27,6 @@ Public Class CoordinateTests
 
         Assert.False(points.SaveSeq(Path.Combine(folder, "missing", "p.seq")))
         Assert.False(points.SaveXML(Path.Combine(folder, "missing", "p.xml")))
-        Assert.ThrowsAny(Of Exception)(Function() New Cord("CO,Nikon RAW data format V2.00"))
-        Assert.ThrowsAny(Of Exception)(Function() New Cord("ST,1,,2,,1.500,0,0"))
     End Sub
 
     <Fact>

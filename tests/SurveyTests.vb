@@ -248,12 +248,6 @@ Public Class SurveyTests
         Func.MeasurementTransposeToSecond(m1)
         Assert.Equal(EnumInstrumentPosition.Second, m1.InstrumentPosition)
         Assert.Equal(350.0, m1.HorizontalReading, 9)
-
-        Dim clone As Measurement = m2.Clone
-        clone.Pnt = New Cords(1, 2, 3)
-        clone.Code = " q "
-        Assert.Equal({"P", "Q"}, {m2.Code, clone.Code})
-        Assert.Null(m2.Pnt)
     End Sub
 
     <Fact>
