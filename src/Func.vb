@@ -321,12 +321,12 @@ Public Class Func
         MeanVa = MeanVa / RawM.Count
 
         ' A plain mean fails when readings straddle zero: 399 and 1 average to 200 instead of 0.
-        ' Readings in both (0, 100] and (300, 400] switch to the sine-based mean below.
+        ' Face-one readings in both (0, 100] and (300, 400] switch to the sine-based mean below.
         test1 = False
         test2 = False
         For i = 0 To RawM.Count - 1
-            If RawM(i).HorizontalReading > 300 AndAlso RawM(i).HorizontalReading <= 400 Then test2 = True
-            If RawM(i).HorizontalReading > 0 AndAlso RawM(i).HorizontalReading <= 100 Then test1 = True
+            If RawM(i).FirstPosHorizontalReading > 300 AndAlso RawM(i).FirstPosHorizontalReading <= 400 Then test2 = True
+            If RawM(i).FirstPosHorizontalReading > 0 AndAlso RawM(i).FirstPosHorizontalReading <= 100 Then test1 = True
         Next
         If test1 Then
             If test2 Then

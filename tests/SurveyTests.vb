@@ -197,14 +197,18 @@ Public Class SurveyTests
         ' Readings on both sides of zero are averaged through their sines.
         s.AddMeasurements(New Measurement("R", 10, 399, 100, 1.5, ""))
         s.AddMeasurements(New Measurement("R", 10, 1, 100, 1.5, ""))
+        ' These straddle zero only once face two is moved to face one.
+        s.AddMeasurements(New Measurement("S", 50, 0.0005, 100, 1.5, ""))
+        s.AddMeasurements(New Measurement("S", 50, 199.9997, 300, 1.5, ""))
         s.CombineMeasurements(False)
-        Assert.Equal({"P", "Q", "R"}, s.Measurements.Select(Function(m) m.Code))
+        Assert.Equal({"P", "Q", "R", "S"}, s.Measurements.Select(Function(m) m.Code))
         Dim p As Measurement = s.GetMeasurement("P")
         Assert.Equal(EnumInstrumentPosition.First, p.InstrumentPosition)
         Assert.Equal(120.001, p.HorizontalReading, 6)
         Assert.Equal(50.002, p.SlopeDistance, 6)
         Assert.Equal(30.15, s.GetMeasurement("Q").SlopeDistance, 6)
         Assert.Equal(0.0, s.GetMeasurement("R").HorizontalReading, 6)
+        Assert.Equal(0.0001, s.GetMeasurement("S").HorizontalReading, 6)
     End Sub
 
     <Fact>
