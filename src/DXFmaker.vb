@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Globalization
 
 Public Class DXFmaker
 
@@ -142,6 +143,7 @@ Public Class DXFmaker
         SW = New StreamWriter(_FileName)
         _IsOpenWrite = True : _IsOpenRead = Not _IsOpenWrite : _IsOpen = True
         WriteOpening()
+        Return True
     End Function
     Public Function Close() As Boolean
         If _IsOpen Then
@@ -149,8 +151,10 @@ Public Class DXFmaker
                 SW.Flush()
                 WriteClosing()
                 SW.Dispose() : SW = Nothing
+                _IsOpenWrite = False
             End If
             _IsOpen = False
+            Return True
         End If
 
     End Function
@@ -215,6 +219,7 @@ Public Class DXFmaker
 
             End If
         Next CC
+        Return True
     End Function
     Private Sub WriteNodes(ByRef P As Cord, ByVal L As String, ByVal c As Integer)
         ' Each entity writer starts with the entity name and ends with a "  0" group code. This
@@ -223,32 +228,32 @@ Public Class DXFmaker
         SW.WriteLine("POINT")
         SW.WriteLine("  8") : SW.WriteLine(L)
         SW.WriteLine(" 62") : SW.WriteLine(c)
-        SW.WriteLine(" 10") : SW.WriteLine(P.X)
-        SW.WriteLine(" 20") : SW.WriteLine(P.Y)
-        SW.WriteLine(" 30") : SW.WriteLine(P.Z)
+        SW.WriteLine(" 10") : SW.WriteLine(P.X.ToString(CultureInfo.InvariantCulture))
+        SW.WriteLine(" 20") : SW.WriteLine(P.Y.ToString(CultureInfo.InvariantCulture))
+        SW.WriteLine(" 30") : SW.WriteLine(P.Z.ToString(CultureInfo.InvariantCulture))
         SW.WriteLine("  0")
     End Sub
     Private Sub WriteICircles(ByRef P As Cord, ByVal L As String, ByVal c As Integer)
         SW.WriteLine("CIRCLE")
         SW.WriteLine("  8") : SW.WriteLine(L)
         SW.WriteLine(" 62") : SW.WriteLine(c)
-        SW.WriteLine(" 10") : SW.WriteLine(P.X)
-        SW.WriteLine(" 20") : SW.WriteLine(P.Y)
-        SW.WriteLine(" 30") : SW.WriteLine(P.Z)
+        SW.WriteLine(" 10") : SW.WriteLine(P.X.ToString(CultureInfo.InvariantCulture))
+        SW.WriteLine(" 20") : SW.WriteLine(P.Y.ToString(CultureInfo.InvariantCulture))
+        SW.WriteLine(" 30") : SW.WriteLine(P.Z.ToString(CultureInfo.InvariantCulture))
         ' The circle radius is fixed at _Radius and does not follow TextScale.
-        SW.WriteLine(" 40") : SW.WriteLine(_Radius)
+        SW.WriteLine(" 40") : SW.WriteLine(_Radius.ToString(CultureInfo.InvariantCulture))
         SW.WriteLine("  0")
     End Sub
     Private Sub WriteTexts(ByRef P As SimText, ByVal L As String, ByVal c As Integer)
         SW.WriteLine("TEXT")
         SW.WriteLine("  8") : SW.WriteLine(L)
         SW.WriteLine(" 62") : SW.WriteLine(c)
-        SW.WriteLine(" 10") : SW.WriteLine(P.InsertionP.X)
-        SW.WriteLine(" 20") : SW.WriteLine(P.InsertionP.Y)
-        SW.WriteLine(" 30") : SW.WriteLine(P.InsertionP.Z)
-        SW.WriteLine(" 40") : SW.WriteLine(P.TextHeight)
+        SW.WriteLine(" 10") : SW.WriteLine(P.InsertionP.X.ToString(CultureInfo.InvariantCulture))
+        SW.WriteLine(" 20") : SW.WriteLine(P.InsertionP.Y.ToString(CultureInfo.InvariantCulture))
+        SW.WriteLine(" 30") : SW.WriteLine(P.InsertionP.Z.ToString(CultureInfo.InvariantCulture))
+        SW.WriteLine(" 40") : SW.WriteLine(P.TextHeight.ToString(CultureInfo.InvariantCulture))
         SW.WriteLine("  1") : SW.WriteLine(P.Caption)
-        SW.WriteLine(" 50") : SW.WriteLine(P.RotationAngle)
+        SW.WriteLine(" 50") : SW.WriteLine(P.RotationAngle.ToString(CultureInfo.InvariantCulture))
         SW.WriteLine("  0")
     End Sub
     Private Sub ValidateLayer(ByRef L As String)
@@ -303,6 +308,7 @@ Public Class DXFmaker
     ' IDisposable
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
+            If disposing Then Close()
         End If
         Me.disposedValue = True
     End Sub

@@ -350,11 +350,11 @@ Partial Public Class frmMain
                     End If
                 Case "Dxf"
                     Try
-                        Dim moDxf As New DXFmaker(txtFileNameSave.Text)
-                        moDxf.OpenWrite()
-                        moDxf.Write(Points)
-                        moDxf.Close()
-                        moDxf = Nothing
+                        Using moDxf As New DXFmaker(txtFileNameSave.Text)
+                            moDxf.OpenWrite()
+                            moDxf.Write(Points)
+                            moDxf.Close()
+                        End Using
                     Catch ex As Exception
                         MsgBox("Προέκυψε αναπάντεχο σφάλμα κατά την προσπάθεια" & vbCrLf & _
                                "αποθήκευσης των δεδομένων σας." & vbCrLf & vbCrLf & _
@@ -514,6 +514,7 @@ Partial Public Class frmMain
 
         If General.ComSettings.SaveXML(General.PortSettingsFile) = False Then
             MsgBox("Οι ρυθμίσεις δεν μπόρεσαν να αποθηκευτούν." & vbCrLf & "Πιθανώς να μην έχετε τα απαραίτητα δικαιώματα πρόσβασης σ'αυτόν τον Η/Υ.", MsgBoxStyle.Critical, "Αποτυχία αποθήκευσης")
+            Exit Sub
         End If
 
         Label8.Text = "Οι ρυθμίσεις σας αποθηκεύτηκαν με επιτυχία."

@@ -33,8 +33,8 @@ Public Class CoordinateTests
     Public Sub DxfHasPointsTextsAndStationCirclesOnTheirLayers()
         Dim file As String = Path.Combine(NewFolder(), "p.dxf")
         Dim dxf As New DXFmaker(file)
-        dxf.OpenWrite()
-        dxf.Write(StationAndPoint())
+        Assert.True(dxf.OpenWrite())
+        Assert.True(dxf.Write(StationAndPoint()))
         dxf.Close()
 
         Dim lines As String() = IO.File.ReadAllLines(file)
@@ -47,6 +47,17 @@ Public Class CoordinateTests
         Assert.Equal({"ENDSEC", "  0", "EOF"}, lines.Skip(lines.Length - 3))
         Assert.Contains("S1", lines)
         Assert.Contains("100.500", lines)
+
+        ' Opened again under a comma-decimal culture, and closed by Dispose alone.
+        InGreek(Sub()
+                    Using dxf
+                        Assert.True(dxf.OpenWrite())
+                        dxf.Write(StationAndPoint())
+                    End Using
+                End Sub)
+        lines = IO.File.ReadAllLines(file)
+        Assert.Contains("1010.25", lines)
+        Assert.Equal({"ENDSEC", "  0", "EOF"}, lines.Skip(lines.Length - 3))
     End Sub
 
     <Fact>

@@ -28,6 +28,19 @@ Friend Module TestFiles
     End Function
 
     ''' <summary>
+    ''' Runs the action under the Greek culture, whose decimal separator is a comma.
+    ''' </summary>
+    Public Sub InGreek(ByVal action As Action)
+        Dim was As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("el-GR")
+        Try
+            action()
+        Finally
+            Thread.CurrentThread.CurrentCulture = was
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Waits for a condition, keeping the calling thread's window messages going.
     ''' </summary>
     Public Sub WaitFor(ByVal condition As Func(Of Boolean), ByVal what As String, Optional ByVal pump As Boolean = False)
