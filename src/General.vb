@@ -16,7 +16,7 @@ Module General
         Dim badFilenameChars() As Char = System.IO.Path.GetInvalidFileNameChars()
         Dim badPathChars() As Char = System.IO.Path.GetInvalidPathChars()
         Dim fileName As String = System.IO.Path.GetFileName(fileNameAndPath)
-        Dim path As String = System.IO.Path.GetDirectoryName(fileNameAndPath)
+        Dim path As String = If(System.IO.Path.GetDirectoryName(fileNameAndPath), "")
         For Each c As Char In badFilenameChars
             If fileName.Contains(c) Then
                 Return False

@@ -32,11 +32,11 @@ Public Class NikonRawFormat2
                 Case "UP", "MP", "CC", "RE"
                     Pt = New SCords
                     Pt.Code = Trim(Csp(1))
-                    Pt.X = Trim(Csp(3))
-                    Pt.Y = Trim(Csp(4))
+                    Pt.X = Number(Trim(Csp(3)))
+                    Pt.Y = Number(Trim(Csp(4)))
                     ' A blank elevation becomes 0.000 so Z always receives a number string.
                     If Csp(5).Trim = "" Then Csp(5) = "0.000"
-                    Pt.Z = Trim(Csp(5))
+                    Pt.Z = Number(Trim(Csp(5)))
                     Pt.Description = Trim(Csp(6))
                     Prj.AddKnownPoint(Pt)
                     KnownPoints.Add(Pt.Code, Pt)
@@ -56,9 +56,9 @@ Public Class NikonRawFormat2
                     Setup.Orientation.Code = Trim(Csp(3))
                     ' ST needs at least eight fields: station at 1, orientation code at 3,
                     ' instrument height at 5 and backsight horizontal reading at 7.
-                    Setup.InstrumentHeight = Trim(Csp(5))
+                    Setup.InstrumentHeight = Number(Trim(Csp(5)))
                     Setup.BackSightMeasurement = New Spectra.Measurement
-                    Setup.BackSightMeasurement.HorizontalReading = Trim(Csp(7))
+                    Setup.BackSightMeasurement.HorizontalReading = Number(Trim(Csp(7)))
 
 
                 ' The field positions differ by record type. CP and SO carry the target height
@@ -66,13 +66,13 @@ Public Class NikonRawFormat2
                 Case "CP"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(3))
+                    M.TargetHeight = Number(Trim(Csp(3)))
                     ' A blank slope distance is replaced by the fixed value 999999.999 rather
                     ' than left empty.
                     If Csp(4).Trim = "" Then Csp(4) = "999999.999"
-                    M.SlopeDistance = Trim(Csp(4))
-                    M.HorizontalReading = Trim(Csp(5))
-                    M.VerticalAngle = Trim(Csp(6))
+                    M.SlopeDistance = Number(Trim(Csp(4)))
+                    M.HorizontalReading = Number(Trim(Csp(5)))
+                    M.VerticalAngle = Number(Trim(Csp(6)))
                     M.Description = Trim(Csp(8))
                     Setup.M.Add(M)
                     M = Nothing
@@ -80,11 +80,11 @@ Public Class NikonRawFormat2
                 Case "SS"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(2))
+                    M.TargetHeight = Number(Trim(Csp(2)))
                     If Csp(3).Trim = "" Then Csp(3) = "999999.999"
-                    M.SlopeDistance = Trim(Csp(3))
-                    M.HorizontalReading = Trim(Csp(4))
-                    M.VerticalAngle = Trim(Csp(5))
+                    M.SlopeDistance = Number(Trim(Csp(3)))
+                    M.HorizontalReading = Number(Trim(Csp(4)))
+                    M.VerticalAngle = Number(Trim(Csp(5)))
                     M.Description = Trim(Csp(7))
                     Setup.M.Add(M)
                     M = Nothing
@@ -93,11 +93,11 @@ Public Class NikonRawFormat2
                 Case "SO"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(3))
+                    M.TargetHeight = Number(Trim(Csp(3)))
                     If Csp(4).Trim = "" Then Csp(4) = "999999.999"
-                    M.SlopeDistance = Trim(Csp(4))
-                    M.HorizontalReading = Trim(Csp(5))
-                    M.VerticalAngle = Trim(Csp(6))
+                    M.SlopeDistance = Number(Trim(Csp(4)))
+                    M.HorizontalReading = Number(Trim(Csp(5)))
+                    M.VerticalAngle = Number(Trim(Csp(6)))
                     Setup.M.Add(M)
                     M = Nothing
 
@@ -107,11 +107,11 @@ Public Class NikonRawFormat2
                 Case "F1", "F2"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(2))
+                    M.TargetHeight = Number(Trim(Csp(2)))
                     If Csp(3).Trim = "" Then Csp(3) = "999999.999"
-                    M.SlopeDistance = Trim(Csp(3))
-                    M.HorizontalReading = Trim(Csp(4))
-                    M.VerticalAngle = Trim(Csp(5))
+                    M.SlopeDistance = Number(Trim(Csp(3)))
+                    M.HorizontalReading = Number(Trim(Csp(4)))
+                    M.VerticalAngle = Number(Trim(Csp(5)))
 
                     If Setup.Orientation Is Nothing Then Setup.Orientation = New Spectra.SCords
                     If M.Code = Setup.Orientation.Code Then
@@ -170,6 +170,7 @@ Public Class NikonRawFormat2
 
         Dim Read As New IO.StreamReader(FullPathFileName)
         Dim Lines As String = Read.ReadToEnd
+        Read.Close()
         Dim LinesArr() As String = Lines.Split(CChar(vbCr))
 
         For i As Integer = 0 To LinesArr.Count - 1
@@ -182,10 +183,10 @@ Public Class NikonRawFormat2
                 Case "UP", "MP", "CC", "RE"
                     Pt = New SCords
                     Pt.Code = Trim(Csp(1))
-                    Pt.X = Trim(Csp(3))
-                    Pt.Y = Trim(Csp(4))
+                    Pt.X = Number(Trim(Csp(3)))
+                    Pt.Y = Number(Trim(Csp(4)))
                     If Csp(5).Trim = "" Then Csp(5) = "0.000"
-                    Pt.Z = Trim(Csp(5))
+                    Pt.Z = Number(Trim(Csp(5)))
                     Pt.Description = Trim(Csp(6))
                     Prj.AddKnownPoint(Pt)
                     Pt = Nothing
@@ -200,17 +201,17 @@ Public Class NikonRawFormat2
                     Setup.Orientation = New SCords : Setup.Station = New SCords
                     Setup.Station.Code = Trim(Csp(1))
                     Setup.Orientation.Code = Trim(Csp(3))
-                    Setup.InstrumentHeight = Trim(Csp(5))
+                    Setup.InstrumentHeight = Number(Trim(Csp(5)))
                     Setup.BackSightMeasurement = New Spectra.Measurement
-                    Setup.BackSightMeasurement.HorizontalReading = Trim(Csp(7))
+                    Setup.BackSightMeasurement.HorizontalReading = Number(Trim(Csp(7)))
 
                 Case "CP"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(3))
-                    M.SlopeDistance = Trim(Csp(4))
-                    M.HorizontalReading = Trim(Csp(5))
-                    M.VerticalAngle = Trim(Csp(6))
+                    M.TargetHeight = Number(Trim(Csp(3)))
+                    M.SlopeDistance = Number(Trim(Csp(4)))
+                    M.HorizontalReading = Number(Trim(Csp(5)))
+                    M.VerticalAngle = Number(Trim(Csp(6)))
                     M.Description = Trim(Csp(8))
                     Setup.M.Add(M)
                     M = Nothing
@@ -218,10 +219,10 @@ Public Class NikonRawFormat2
                 Case "SS"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(2))
-                    M.SlopeDistance = Trim(Csp(3))
-                    M.HorizontalReading = Trim(Csp(4))
-                    M.VerticalAngle = Trim(Csp(5))
+                    M.TargetHeight = Number(Trim(Csp(2)))
+                    M.SlopeDistance = Number(Trim(Csp(3)))
+                    M.HorizontalReading = Number(Trim(Csp(4)))
+                    M.VerticalAngle = Number(Trim(Csp(5)))
                     M.Description = Trim(Csp(7))
                     Setup.M.Add(M)
                     M = Nothing
@@ -229,20 +230,20 @@ Public Class NikonRawFormat2
                 Case "SO"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(3))
-                    M.SlopeDistance = Trim(Csp(4))
-                    M.HorizontalReading = Trim(Csp(5))
-                    M.VerticalAngle = Trim(Csp(6))
+                    M.TargetHeight = Number(Trim(Csp(3)))
+                    M.SlopeDistance = Number(Trim(Csp(4)))
+                    M.HorizontalReading = Number(Trim(Csp(5)))
+                    M.VerticalAngle = Number(Trim(Csp(6)))
                     Setup.M.Add(M)
                     M = Nothing
 
                 Case "F1", "F2"
                     M = New Spectra.Measurement
                     M.Code = Trim(Csp(1))
-                    M.TargetHeight = Trim(Csp(2))
-                    M.SlopeDistance = Trim(Csp(3))
-                    M.HorizontalReading = Trim(Csp(4))
-                    M.VerticalAngle = Trim(Csp(5))
+                    M.TargetHeight = Number(Trim(Csp(2)))
+                    M.SlopeDistance = Number(Trim(Csp(3)))
+                    M.HorizontalReading = Number(Trim(Csp(4)))
+                    M.VerticalAngle = Number(Trim(Csp(5)))
 
                     If Setup.Orientation Is Nothing Then Setup.Orientation = New Spectra.SCords
                     If M.Code = Setup.Orientation.Code Then
@@ -267,6 +268,13 @@ Public Class NikonRawFormat2
 
         Csp = Nothing : LinesArr = Nothing 'Pass the Garbage Collector
         Return Prj
+    End Function
+
+    ''' <summary>
+    ''' A number as the instrument writes it, with a point as decimal separator.
+    ''' </summary>
+    Private Shared Function Number(ByVal text As String) As Double
+        Return Double.Parse(text, Globalization.CultureInfo.InvariantCulture)
     End Function
 
 End Class

@@ -18,8 +18,8 @@ Public Class Read
             While Not MyReader.EndOfData
                 Try
                     ' Each row needs at least eight fields, in the order CD, ST, BS, TH, HA, VA,
-                    ' SD, IH. CDbl parses with the current culture and throws on non-numeric text,
-                    ' and that error is not caught here.
+                    ' SD, IH. Numbers take a point as decimal separator whatever the culture, and
+                    ' non-numeric text throws an error that is not caught here.
                     Dim currentRow As String() = MyReader.ReadFields()
                     Dim txm As New TXMFormat
                     With txm
@@ -27,11 +27,11 @@ Public Class Read
                         .CD = currentRow(0).ToUpper.Trim()
                         .ST = currentRow(1).ToUpper.Trim()
                         .BS = currentRow(2).ToUpper.Trim()
-                        .TH = CDbl(currentRow(3).Trim)
-                        .HA = CDbl(currentRow(4).Trim)
-                        .VA = CDbl(currentRow(5).Trim)
-                        .SD = CDbl(currentRow(6).Trim)
-                        .IH = CDbl(currentRow(7).Trim)
+                        .TH = Double.Parse(currentRow(3).Trim, Globalization.CultureInfo.InvariantCulture)
+                        .HA = Double.Parse(currentRow(4).Trim, Globalization.CultureInfo.InvariantCulture)
+                        .VA = Double.Parse(currentRow(5).Trim, Globalization.CultureInfo.InvariantCulture)
+                        .SD = Double.Parse(currentRow(6).Trim, Globalization.CultureInfo.InvariantCulture)
+                        .IH = Double.Parse(currentRow(7).Trim, Globalization.CultureInfo.InvariantCulture)
                     End With
                     TXMReadedValues.Add(txm)
                     txm = Nothing
@@ -116,9 +116,9 @@ Public Class Read
                     Dim s As New SCords
                     Dim currentRow As String() = MyReader.ReadFields()
                     s.Code = currentRow(0).ToUpper.Trim()
-                    s.X = CDbl(currentRow(1).Trim())
-                    s.Y = CDbl(currentRow(2).Trim)
-                    s.Z = CDbl(currentRow(3).Trim)
+                    s.X = Double.Parse(currentRow(1).Trim(), Globalization.CultureInfo.InvariantCulture)
+                    s.Y = Double.Parse(currentRow(2).Trim, Globalization.CultureInfo.InvariantCulture)
+                    s.Z = Double.Parse(currentRow(3).Trim, Globalization.CultureInfo.InvariantCulture)
                     LSCoords.Add(s)
                     s = Nothing
                 Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException

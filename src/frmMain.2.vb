@@ -266,10 +266,10 @@ Partial Public Class frmMain
         Dim i As Int32
         Try
             txt = My.Computer.FileSystem.ReadAllText(FromFileRawToConvert)
-            Array = txt.Split(ControlChars.CrLf)
+            Array = txt.Split(New String() {ControlChars.CrLf, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
             For i = 0 To Array.Count - 1
-                ' Blank pieces are kept here. SaveNikonRawDataFormat writes them out as empty
-                ' lines, while SaveRaw drops them.
+                ' Lines may end in CR LF, CR or LF. Empty lines are dropped, as SaveRaw drops them,
+                ' since CheckDataValidity reads the first character of every line.
                 TSReader.Add(Array(i))
             Next
 
@@ -289,8 +289,9 @@ Partial Public Class frmMain
     End Function
     Private Function SaveAsXRTC4Format() As Boolean
         Try
-            ' Any exception is swallowed, and the caller sees only False.
-            MyFieldJob.SaveXRTC(txtFileNameSave.Text)
+            ' Any exception is swallowed, and the caller sees only False, as it does for a path
+            ' that SaveXRTC refuses.
+            If Not MyFieldJob.SaveXRTC(txtFileNameSave.Text) Then Return False
         Catch ex As Exception
             Return False
         End Try

@@ -165,12 +165,16 @@ Public Class WindowTests
             w.Form.cmbSaveFormat.SelectedItem = "Raw Data"
             w.Form.txtFileNameSave.Text = Path.Combine(folder, "job.raw")
             w.Form.Button1.PerformClick()
-            Assert.Equal(File.ReadAllLines(Data("survey.raw")), File.ReadAllLines(Path.Combine(folder, "job.raw")).Where(Function(l) l <> ""))
+            Assert.Equal(File.ReadAllLines(Data("survey.raw")), File.ReadAllLines(Path.Combine(folder, "job.raw")))
 
             w.Form.cmbSaveFormat.SelectedItem = "ΕΞΑΡΤΗΣΗ 4 format"
             w.Form.txtFileNameSave.Text = Path.Combine(folder, "job.txm")
             w.Form.Button1.PerformClick()
             Assert.Equal(4, File.ReadAllLines(Path.Combine(folder, "job_Points.txm")).Length)
+            w.Form.txtFileNameSave.Text = Path.Combine(folder, "missing", "job.txm")
+            w.Form.Button1.PerformClick()
+            Assert.StartsWith("Προειδοποίηση", w.Messages.Last)
+            File.Delete(TempFile)
 
             w.Form.cmbSaveFormat.SelectedItem = "Raw Data Xml"
             w.Form.txtFileNameSave.Text = Path.Combine(folder, "job.xml")
