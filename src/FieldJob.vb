@@ -4,6 +4,7 @@ Imports System.Xml.Serialization
 Imports System.Text
 Imports System.Runtime.Serialization.Formatters
 Imports System.Runtime.Serialization.Formatters.Binary
+Imports System.Globalization
 
 <Serializable()> Public Class FieldJob
     Private _JobName As String
@@ -463,6 +464,7 @@ EndZero:
         Dim SolvedNow As Integer = 0
         Dim SolvedBefore As Integer = -1
         Dim bChange As Boolean = False
+        Dim bStalled As Boolean = False
         Dim tempL As List(Of SCords)
         For i = 0 To ISetup.Count - 1
             TotalSolved = TotalSolved + ISetup(i).Count
@@ -483,6 +485,9 @@ EndZero:
                 SolvedNow = SolvedNow + ISetup(in1).SolvedCount
             Next
             If SolvedBefore = SolvedNow Then
+                ' A second pass in a row with nothing new solved ends the search: the rest can't be.
+                If bStalled Then Exit While
+                bStalled = True
                 ' Merge known codes to particular measurements for orientation if their code differ
                 For in1 As Integer = 0 To ISetup.Count - 1
                     If ISetup(in1).SolvedCount = 0 Then
@@ -508,6 +513,8 @@ EndZero:
                     End If
                 Next
                 Call AfterAddKnownPointOrSetup()
+            Else
+                bStalled = False
             End If
         End While
         If bChange Then
@@ -536,24 +543,26 @@ EndZero:
         Dim strName As String
         Dim ss As New StringBuilder
         Dim sb As New StringBuilder
-        For Each IS1 As InstrumentSetup In Setups
+        For Each IS1 As InstrumentSetup In If(Setups, New List(Of InstrumentSetup))
             If IS1.CheckCombinability Then IS1.CombineMeasurements(True)
         Next
-        For Each IS1 As InstrumentSetup In Setups
-            Dim stname As Object = IS1.Station.Code
-            Dim orname As Object = IS1.Orientation.Code
+        For Each IS1 As InstrumentSetup In If(Setups, New List(Of InstrumentSetup))
+            ' An unresolved station or orientation is written under the code it asks for.
+            Dim stname As Object = If(IS1.Station IsNot Nothing, IS1.Station.Code, IS1._NeededStationCode)
+            Dim orname As Object = If(IS1.Orientation IsNot Nothing, IS1.Orientation.Code, IS1._NeededOrientationCode)
             Dim orH As Double = IS1.InstrumentHeight
+            firstRX = 0
             If IS1.BackSightMeasurement IsNot Nothing Then
                 firstRX = IS1.BackSightMeasurement.FirstPosHorizontalReading
-                sb.AppendLine(IS1.BackSightMeasurement.Code & ", " & stname & ", " & orname & ", " & IS1.BackSightMeasurement.TargetHeight.ToString("0.0000") & ", " & "0.00000" & ", " & IS1.BackSightMeasurement.FirstPosVerticalAngle.ToString("0.00000") & ", " & IS1.BackSightMeasurement.SlopeDistance.ToString("0.0000") & ", " & orH.ToString("0.0000"))
+                sb.AppendLine(IS1.BackSightMeasurement.Code & ", " & stname & ", " & orname & ", " & IS1.BackSightMeasurement.TargetHeight.ToString("0.0000", CultureInfo.InvariantCulture) & ", " & "0.00000" & ", " & IS1.BackSightMeasurement.FirstPosVerticalAngle.ToString("0.00000", CultureInfo.InvariantCulture) & ", " & IS1.BackSightMeasurement.SlopeDistance.ToString("0.0000", CultureInfo.InvariantCulture) & ", " & orH.ToString("0.0000", CultureInfo.InvariantCulture))
             End If
             For Each m As Measurement In IS1.M
                 Dim firstR As Double = m.FirstPosHorizontalReading - firstRX
                 If firstR < 0.0# Then firstR += 400.0#
                 If IsNumeric(m.Code) Then
-                    ss.AppendLine(m.Code & ", " & stname & ", " & orname & ", " & m.TargetHeight.ToString("0.0000") & ", " & firstR.ToString("0.00000") & ", " & m.FirstPosVerticalAngle.ToString("0.00000") & ", " & m.SlopeDistance.ToString("0.0000") & ", " & orH.ToString("0.0000"))
+                    ss.AppendLine(m.Code & ", " & stname & ", " & orname & ", " & m.TargetHeight.ToString("0.0000", CultureInfo.InvariantCulture) & ", " & firstR.ToString("0.00000", CultureInfo.InvariantCulture) & ", " & m.FirstPosVerticalAngle.ToString("0.00000", CultureInfo.InvariantCulture) & ", " & m.SlopeDistance.ToString("0.0000", CultureInfo.InvariantCulture) & ", " & orH.ToString("0.0000", CultureInfo.InvariantCulture))
                 Else
-                    sb.AppendLine(m.Code & ", " & stname & ", " & orname & ", " & m.TargetHeight.ToString("0.0000") & ", " & firstR.ToString("0.00000") & ", " & m.FirstPosVerticalAngle.ToString("0.00000") & ", " & m.SlopeDistance.ToString("0.0000") & ", " & orH.ToString("0.0000"))
+                    sb.AppendLine(m.Code & ", " & stname & ", " & orname & ", " & m.TargetHeight.ToString("0.0000", CultureInfo.InvariantCulture) & ", " & firstR.ToString("0.00000", CultureInfo.InvariantCulture) & ", " & m.FirstPosVerticalAngle.ToString("0.00000", CultureInfo.InvariantCulture) & ", " & m.SlopeDistance.ToString("0.0000", CultureInfo.InvariantCulture) & ", " & orH.ToString("0.0000", CultureInfo.InvariantCulture))
                 End If
             Next
         Next
@@ -576,8 +585,11 @@ EndZero:
         Catch ex As Exception
             Throw ex
         End Try
-        ser.Serialize(fs, Me)
-        fs.Dispose()
+        Try
+            ser.Serialize(fs, Me)
+        Finally
+            fs.Dispose()
+        End Try
         fs.Close()
         fs = Nothing
         ser = Nothing
@@ -590,8 +602,11 @@ EndZero:
         Catch ex As Exception
             Throw ex
         End Try
-        binaryFormatter.Serialize(stream, Me)
-        stream.Dispose()
+        Try
+            binaryFormatter.Serialize(stream, Me)
+        Finally
+            stream.Dispose()
+        End Try
         stream.Close()
         stream = Nothing
         binaryFormatter = Nothing
@@ -606,8 +621,11 @@ EndZero:
         Catch ex As Exception
             Throw ex
         End Try
-        fcpy = CType(ser.Deserialize(reader), FieldJob)
-        reader.Dispose()
+        Try
+            fcpy = CType(ser.Deserialize(reader), FieldJob)
+        Finally
+            reader.Dispose()
+        End Try
         reader.Close()
         reader = Nothing
         ser = Nothing
@@ -634,8 +652,12 @@ EndZero:
             Throw ex
         End Try
         binaryFormatter = New Runtime.Serialization.Formatters.Binary.BinaryFormatter
-        fcpy = CType(binaryFormatter.Deserialize(stream), FieldJob)
-        stream.Close()
+        binaryFormatter.Binder = New JobBinder
+        Try
+            fcpy = CType(binaryFormatter.Deserialize(stream), FieldJob)
+        Finally
+            stream.Close()
+        End Try
         binaryFormatter = Nothing
         CopyFrom(fcpy)
         fcpy.ClearSetups()
@@ -644,6 +666,21 @@ EndZero:
         GC.Collect()
         GC.Collect()
     End Sub
+
+    ''' <summary>
+    ''' Lets LoadFromBinary build only the types that a saved job is made of.
+    ''' </summary>
+    Private Class JobBinder
+        Inherits Runtime.Serialization.SerializationBinder
+        Private Shared ReadOnly Allowed As Type() = {GetType(FieldJob), GetType(InstrumentSetup), GetType(Measurement), GetType(SCords), GetType(Cords),
+            GetType(EnumPointType), GetType(List(Of InstrumentSetup)), GetType(List(Of Measurement)), GetType(Dictionary(Of String, SCords)),
+            GetType(KeyValuePair(Of String, SCords)), EqualityComparer(Of String).Default.GetType}
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
+            If Array.IndexOf(Allowed, t) < 0 Then Throw New Runtime.Serialization.SerializationException("Not a part of a field job: " & typeName)
+            Return t
+        End Function
+    End Class
 
 #End Region
 

@@ -16,8 +16,8 @@ Public Class InstrumentSetup
     ''' Multiplies only the horizontal offsets in Solve. Heights are never scaled.
     ''' </summary>
     Friend _Scale As Double = 1
-    Friend _NeededStationCode As String, _NeededOrientationCode As String
-    Friend _OrientationChanged As Boolean, _GenuineOrientationCode As String
+    Friend _NeededStationCode As String = "", _NeededOrientationCode As String = ""
+    Friend _OrientationChanged As Boolean, _GenuineOrientationCode As String = ""
     Friend M As New List(Of Measurement)
     Private _Station As SCords, _Orientation As SCords, _BSM As Measurement
     '____________________________________________________________________________
@@ -217,7 +217,8 @@ Public Class InstrumentSetup
         Set(ByVal value As List(Of Measurement))
             ' Copies the items into a new list, so adding to or removing from the caller's
             ' list later does not change M. The measurement objects themselves are shared.
-            If Not M Is Nothing Then M.Clear() : M = Nothing
+            ' M's own list, given back, is copied before it is let go.
+            If Not M Is Nothing AndAlso M IsNot value Then M.Clear() : M = Nothing
             M = New List(Of Measurement)
             For i As Integer = 0 To value.Count - 1 : M.Add(value(i)) : Next
         End Set
@@ -352,7 +353,7 @@ Public Class InstrumentSetup
         Pi_Init = Math.PI / 200
         For i As Integer = 0 To M.Count - 1
             ' The orientation target itself is marked solved but gets no new point.
-            If M(i).Code = _Orientation.Code Then M(i)._Solved = True : Continue For
+            If _Orientation IsNot Nothing AndAlso M(i).Code = _Orientation.Code Then M(i)._Solved = True : Continue For
             With M(i)
                 AngFinal = .FirstPosHorizontalReading - Ang0
                 ' Keeps the turned angle within 0 to 400. Example: backsight reading 350 and
@@ -386,7 +387,7 @@ Public Class InstrumentSetup
         For i As Integer = 0 To M.Count - 1
             If Not M(i).Code = Code.ToUpper.Trim Then Continue For
             With M(i)
-                If .Code = _Orientation.Code Then Continue For
+                If _Orientation IsNot Nothing AndAlso .Code = _Orientation.Code Then Continue For
                 AngFinal = .FirstPosHorizontalReading - Ang0
                 If AngFinal < 0 Then AngFinal += 400
                 .Pnt = Nothing : .Pnt = New Cords
@@ -414,7 +415,7 @@ Public Class InstrumentSetup
         Pi_Init = Math.PI / 200
         For i As Integer = 0 To ML.Count - 1
             With ML(i)
-                If .Code = _Orientation.Code Then Continue For
+                If _Orientation IsNot Nothing AndAlso .Code = _Orientation.Code Then Continue For
                 AngFinal = .FirstPosHorizontalReading - Ang0
                 If AngFinal < 0 Then AngFinal += 400
                 .Pnt = Nothing : .Pnt = New Cords
@@ -597,7 +598,7 @@ Public Class InstrumentSetup
         If Not _Orientation Is Nothing Then s.AppendLine("Orientation: ".PadRight(25) & _Orientation.ToString) Else s.AppendLine("Orientation: ".PadRight(25) & "Not Found" & " / / / Code Requested: " & IIf(_NeededOrientationCode.Trim = "", "Not Found", _NeededOrientationCode.ToUpper.Trim))
         If _BSM Is Nothing Then s.AppendLine("BackSightMeasurement: ".PadRight(25) & " Not Found") Else s.AppendLine("BackSightMeasurement: ".PadRight(25) & _BSM.ToString)
         s.AppendLine("IH= " & Format(_IH, "0.000") & " Azimuth= " & Format(BaseAzimuth, "0.00000"))
-        For i As Integer = 0 To M.Count - 1
+        For i As Integer = 0 To Count - 1
             s.AppendLine(M(i).ToString())
         Next
         Return s.ToString

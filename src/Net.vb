@@ -111,11 +111,11 @@ Imports System.Text
     Default Public Property Measurement(ByVal Index As Integer) As Spectra.NetMeasurement
         Get
             ' An out-of-range get returns Nothing, and an out-of-range set is ignored.
-            If (Index < 0 Or Index > M.Count - 1) Then Return Nothing
+            If (M Is Nothing OrElse Index < 0 Or Index > M.Count - 1) Then Return Nothing
             Return M(Index)
         End Get
         Set(ByVal value As Spectra.NetMeasurement)
-            If (Index < 0 Or Index > M.Count - 1) Then Return
+            If (M Is Nothing OrElse Index < 0 Or Index > M.Count - 1) Then Return
             M(Index) = Nothing
             M(Index) = value
         End Set
@@ -148,10 +148,11 @@ Imports System.Text
         Next
     End Sub
     ''' <summary>
-    ''' Leaves M as Nothing, not empty. AddNetMeasurement re-creates the list, but members that read
-    ''' M.Count without a check need a list to exist.
+    ''' Leaves M as Nothing, not empty. AddNetMeasurement re-creates the list, and the other
+    ''' members take Nothing as no measurements.
     ''' </summary>
     Public Sub Clear()
+        If (M Is Nothing) Then Return
         M.Clear()
         M = Nothing
         GC.Collect()
@@ -162,6 +163,7 @@ Imports System.Text
         M.Add(nm)
     End Sub
     Public Sub RemoveNetMeasurements(PointUse As Spectra.EnumPointUse, PointCode As String, ParamArray Types As Spectra.EnumNetMeasurement())
+        If (M Is Nothing) Then Return
         Dim i As Integer
         ' Iterating backwards keeps RemoveAt from shifting items not yet visited.
         For i = M.Count - 1 To 0 Step -1
@@ -187,6 +189,7 @@ Imports System.Text
         If (M.Count = 0) Then Clear()
     End Sub
     Public Sub RemoveNetMeasurements(ParamArray Types As Spectra.EnumNetMeasurement())
+        If (M Is Nothing) Then Return
         Dim i As Integer
         For i = M.Count - 1 To 0 Step -1
             If (Types.Contains(M(i).Type)) Then
@@ -198,6 +201,7 @@ Imports System.Text
     Public Function GetNetMeasurementsList(ParamArray Types As EnumNetMeasurement()) As List(Of NetMeasurement)
         Dim l As List(Of NetMeasurement)
         l = New List(Of NetMeasurement)
+        If (M Is Nothing) Then Return l
         Dim i As Integer
         For i = 0 To M.Count - 1
             If (Types.Contains(M(i).Type)) Then l.Add(M(i))
@@ -211,6 +215,7 @@ Imports System.Text
     Public Function GetNetMeasurements(ParamArray Types As Spectra.EnumNetMeasurement()) As Net
         Dim n As Net
         n = New Net
+        If (M Is Nothing) Then Return n
         Dim i As Integer
         For i = 0 To M.Count - 1
             If (Types.Contains(M(i).Type)) Then n.AddNetMeasurement(M(i))
@@ -286,9 +291,9 @@ Imports System.Text
                         M.Add(Msr)
                         Msr = Nothing
                     End If
-                    ' A height difference needs a Station object for its Z. It is the target's
-                    ' known Z minus the station Z.
-                    If (CollectTypes.Contains(EnumNetMeasurement.Dh) AndAlso FromFieldJob.Setups(x).Station IsNot Nothing) Then
+                    ' A height difference needs a Station object and a known target for their Z. It
+                    ' is the target's known Z minus the station Z.
+                    If (CollectTypes.Contains(EnumNetMeasurement.Dh) AndAlso FromFieldJob.Setups(x).Station IsNot Nothing AndAlso FromFieldJob.GetKnownPoint(FromFieldJob.Setups(x).Measurements(y).Code) IsNot Nothing) Then
                         Msr = New Spectra.NetMeasurement
                         Msr.FromPoint = StationCode
                         Msr.BackPoint = BackSightCode

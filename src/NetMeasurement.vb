@@ -219,7 +219,7 @@
 
                 ElseIf ForUse = EnumDerivatives.theta Then
 
-                    Return -1
+                    Return 0
 
                 End If
             End If

@@ -36,10 +36,19 @@ Public Class SurveyTests
         job.RemoveNonFixedPoints()
         Assert.Null(job.GetKnownPoint("1"))
         Assert.Equal(2, job.KnownPointsCount)
+
+        ' A given bearing stands in for the orientation point.
+        Dim given As New InstrumentSetup(1.5, job.GetKnownPoint("A"), Nothing) With {.BaseAzimuth = 100}
+        given.AddMeasurements(New Measurement("7", 10, 0, 100, 1.5, ""))
+        given.Solve()
+        Assert.Equal({1010.0, 1000.0}, {Math.Round(given.GetMeasurement("7").Pnt.X, 6), Math.Round(given.GetMeasurement("7").Pnt.Y, 6)})
     End Sub
 
     <Fact>
     Public Sub NikonRawLinesBuildSetupsKnownPointsAndBacksight()
+        InGreek(AddressOf NikonRawLinesBuildSetupsKnownPointsAndBacksightInGreek)
+    End Sub
+    Private Shared Sub NikonRawLinesBuildSetupsKnownPointsAndBacksightInGreek()
         Dim lines As New List(Of String)(File.ReadAllText(Data("survey.raw")).Split(ControlChars.Cr))
         Dim job As FieldJob = New NikonRawFormat2().Convert(lines)
 
@@ -64,11 +73,17 @@ Public Class SurveyTests
         Assert.Equal(2, fromFile.SetupCount)
         Assert.Equal("A", fromFile.Setup(0).Station.Code)
         Assert.NotSame(fromFile.GetKnownPoint("A"), fromFile.Setup(0).Station)
+        Assert.Equal(1.6, fromFile.Setup(1).InstrumentHeight)
+        ' The file is closed again once read.
+        File.Open(Data("survey.raw"), FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
         Assert.Equal(0, New NikonRawFormat2().Convert(Path.Combine(NewFolder(), "missing.raw")).SetupCount)
     End Sub
 
     <Fact>
     Public Sub SaveXRTCWritesTheStationsAndPointsFiles()
+        InGreek(AddressOf SaveXRTCWritesTheStationsAndPointsFilesInGreek)
+    End Sub
+    Private Shared Sub SaveXRTCWritesTheStationsAndPointsFilesInGreek()
         Dim lines As New List(Of String)(File.ReadAllText(Data("survey.raw")).Split(ControlChars.Cr))
         Dim job As FieldJob = New NikonRawFormat2().Convert(lines)
         Dim folder As String = NewFolder()
@@ -84,6 +99,21 @@ Public Class SurveyTests
                       "4, B, A, 1.5000, 100.00000, 100.00000, 20.0000, 1.6000"},
                      File.ReadAllLines(Path.Combine(folder, "job_Points.txm")))
         Assert.False(job.SaveXRTC(Path.Combine(folder, "no-such-folder", "job.txm")))
+        Assert.False(job.SaveXRTC(Path.GetPathRoot(folder)))
+
+        ' Setups read from a .txm with no known points keep their codes. The second has no
+        ' backsight reading, so its readings are written as they were taken.
+        Dim txm As String = Path.Combine(folder, "two.txm")
+        File.WriteAllText(txm, "B, A, B, 1.5, 50, 100, 100, 1.5" & vbCrLf & "1, A, B, 1.5, 150, 100, 50, 1.5" & vbCrLf & "4, B, A, 1.5, 100, 100, 20, 1.6" & vbCrLf)
+        Dim codesOnly As New FieldJob
+        For Each s As InstrumentSetup In Read.MeasurementsFromXRTCRaw(txm)
+            codesOnly.AddInstrumentSetup(s)
+        Next
+        Assert.True(codesOnly.BackSightMeasurementsMissing)
+        Assert.True(codesOnly.SaveXRTC(Path.Combine(folder, "again.txm")))
+        Assert.Equal({"1, A, B, 1.5000, 100.00000, 100.00000, 50.0000, 1.5000",
+                      "4, B, A, 1.5000, 100.00000, 100.00000, 20.0000, 1.6000"},
+                     File.ReadAllLines(Path.Combine(folder, "again_Points.txm")))
     End Sub
 
     <Fact>
@@ -153,6 +183,16 @@ Public Class SurveyTests
         Assert.Equal({"1"}, n.NonFixedPoints.Select(Function(p) p.Code))
         Assert.Null(job.GetKnownPoint("1"))
         Assert.Null(job.Setup(1).Station)
+
+        ' A setup oriented to Z, which is no known point, is never solved; collecting still ends.
+        Dim stuck As FieldJob = NetJob()
+        Dim txm As String = Path.Combine(NewFolder(), "stuck.txm")
+        File.WriteAllText(txm, "Z, A, Z, 1.5, 0, 100, 40, 1.5" & vbCrLf & "5, A, Z, 1.5, 100, 100, 30, 1.5" & vbCrLf)
+        stuck.AddInstrumentSetup(Read.MeasurementsFromXRTCRaw(txm)(0))
+        Dim collecting = Threading.Tasks.Task.Run(Function() New Net(stuck, EnumNetMeasurement.Distance, EnumNetMeasurement.Dh))
+        Assert.True(collecting.Wait(20000))
+        Assert.Contains(collecting.Result.Measurements, Function(m) m.Type = EnumNetMeasurement.Distance AndAlso m.ToPoint = "5")
+        Assert.DoesNotContain(collecting.Result.Measurements, Function(m) m.Type = EnumNetMeasurement.Dh AndAlso m.ToPoint = "5")
     End Sub
 
     <Fact>
@@ -176,6 +216,8 @@ Public Class SurveyTests
         Assert.Equal(3, n.GetNetMeasurements(EnumNetMeasurement.Angle).Measurements.Count)
         n.RemoveNetMeasurements(EnumNetMeasurement.Distance, EnumNetMeasurement.Direction, EnumNetMeasurement.Angle)
         Assert.Null(n.Measurements)
+        n.RemoveNetMeasurements(EnumPointUse.Target, "1", EnumNetMeasurement.Distance)
+        Assert.Empty(n.GetNetMeasurementsList(EnumNetMeasurement.Distance))
     End Sub
 
     <Fact>
@@ -209,16 +251,26 @@ Public Class SurveyTests
         Assert.Equal(30.15, s.GetMeasurement("Q").SlopeDistance, 6)
         Assert.Equal(0.0, s.GetMeasurement("R").HorizontalReading, 6)
         Assert.Equal(0.0001, s.GetMeasurement("S").HorizontalReading, 6)
+
+        ' The list handed out can be given back, and a setup with no orientation reports.
+        s.Measurements = s.Measurements
+        Assert.Equal(4, s.Count)
+        Assert.Contains("Code: S", s.ToString)
+        s.ClearMeasurements()
+        Assert.StartsWith("Station: ", s.ToString)
     End Sub
 
     <Fact>
     Public Sub ReadersLoadTxmRowsAndSeqPoints()
-        Dim setups As List(Of InstrumentSetup) = Read.MeasurementsFromXRTCRaw(Data("net.txm"))
+        Dim setups As List(Of InstrumentSetup) = Nothing, points As List(Of SCords) = Nothing
+        InGreek(Sub()
+                    setups = Read.MeasurementsFromXRTCRaw(Data("net.txm"))
+                    points = Read.CordsFromSEQ(Data("points.seq"))
+                End Sub)
         Assert.Equal({"A", "1", "B"}, setups.Select(Function(s) s.NeededStationCode))
         Dim m As Measurement = setups(1).Measurements(1)
         Assert.Equal({"B", "111.8034", "70.48328", "100", "1.5"}, {m.Code, CStr(m.SlopeDistance), CStr(m.HorizontalReading), CStr(m.VerticalAngle), CStr(m.TargetHeight)})
 
-        Dim points As List(Of SCords) = Read.CordsFromSEQ(Data("points.seq"))
         Assert.Equal({"S1,1000,1000,100", "1,1050,1000,100", "2,1049.497,950.503,99.8"}, points.Select(Function(p) p.ToString))
         Assert.True(points(0).Fixed)
 
@@ -277,7 +329,7 @@ Public Class SurveyTests
 
         Dim dir As New NetMeasurement(EnumNetMeasurement.Direction, 40, 0, "S", "T")
         Assert.Equal(-40 / 2500 * 6366.197723675814, dir.Der(EnumDerivatives.x, "S", pts), 9)
-        Assert.Equal(-1.0, dir.Der(EnumDerivatives.theta, "T", pts))
+        Assert.Equal({-1.0, 0.0}, {dir.Der(EnumDerivatives.theta, "S", pts), dir.Der(EnumDerivatives.theta, "T", pts)})
 
         Dim ang As New NetMeasurement(EnumNetMeasurement.Angle, 40, 0, "S", "T") With {.BackPoint = "B"}
         Dim sumX As Double = {"S", "T", "B"}.Sum(Function(c) ang.Der(EnumDerivatives.x, c, pts))
