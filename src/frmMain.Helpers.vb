@@ -1,7 +1,6 @@
 Imports System.Xml
 Imports System.IO
 Imports System.Text
-Imports PetzoldSerialPortNET
 Imports System.IO.Ports
 Imports System.Threading.Thread
 Partial Public Class frmMain
