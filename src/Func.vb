@@ -276,26 +276,22 @@ Public Class Func
         Dim MeanHr As Double = 0
 
         Dim i As Integer
-        Dim test1 As Boolean
-        Dim test2 As Boolean
+        Dim InFirstQuadrant As Boolean
+        Dim InFourthQuadrant As Boolean
         Dim Sin_v() As Double
         Dim tempASin As Double
 
 
         Dim Dh() As Double
-        Dim sum_Dh As Double
         Dim Va() As Double
         Dim sum_Va As Double
-        Dim CK As Boolean = True
+        Dim SameTargetHeight As Boolean = True
 
-        Dim Dh_i As Double
-        Dim Va_i As Double
-        Dim Ht_i As Double
-        Dim TargetHeigh As Double
+        Dim TargetHeight As Double
 
         Dim M_mean As Measurement
 
-        TargetHeigh = RawM(0).TargetHeight
+        TargetHeight = RawM(0).TargetHeight
 
         For i = RawM.Count - 1 To 0 Step -1
             If RawM(i).Code <> MeanMScode Then Throw (New Exception("Code must match in every measurement."))
@@ -314,7 +310,7 @@ Public Class Func
             ' HorizontalDistance is summed here, so MeanSd holds the mean horizontal distance, not
             ' a slope distance.
             MeanSd = MeanSd + RawM(i).HorizontalDistance
-            If TargetHeigh <> RawM(i).TargetHeight Then CK = False
+            If TargetHeight <> RawM(i).TargetHeight Then SameTargetHeight = False
         Next
         MeanHr = MeanHr / RawM.Count
         MeanSd = MeanSd / RawM.Count
@@ -322,14 +318,14 @@ Public Class Func
 
         ' A plain mean fails when readings straddle zero: 399 and 1 average to 200 instead of 0.
         ' Face-one readings in both (0, 100] and (300, 400] switch to the sine-based mean below.
-        test1 = False
-        test2 = False
+        InFirstQuadrant = False
+        InFourthQuadrant = False
         For i = 0 To RawM.Count - 1
-            If RawM(i).FirstPosHorizontalReading > 300 AndAlso RawM(i).FirstPosHorizontalReading <= 400 Then test2 = True
-            If RawM(i).FirstPosHorizontalReading > 0 AndAlso RawM(i).FirstPosHorizontalReading <= 100 Then test1 = True
+            If RawM(i).FirstPosHorizontalReading > 300 AndAlso RawM(i).FirstPosHorizontalReading <= 400 Then InFourthQuadrant = True
+            If RawM(i).FirstPosHorizontalReading > 0 AndAlso RawM(i).FirstPosHorizontalReading <= 100 Then InFirstQuadrant = True
         Next
-        If test1 Then
-            If test2 Then
+        If InFirstQuadrant Then
+            If InFourthQuadrant Then
                 ReDim Sin_v(RawM.Count - 1)
                 MeanHr = 0
                 For i = 0 To RawM.Count - 1
@@ -362,20 +358,15 @@ Public Class Func
 
         ' All target heights are equal, so vertical angles can be averaged directly. Slope =
         ' horizontal / sin(V); at V = 100 (horizontal sight) slope equals horizontal.
-        If CK Then '###############        Simple mean
+        If SameTargetHeight Then '###############        Simple mean
 
             M_mean.VerticalAngle = MeanVa
             M_mean.TargetHeight = RawM(0).TargetHeight
             M_mean.SlopeDistance = MeanSd / (System.Math.Sin(MeanVa * System.Math.PI / 200.0))
         Else '#############           Complexed mean
             ReDim Dh(RawM.Count - 1)
-            sum_Dh = 0
             ReDim Va(RawM.Count - 1)
             For i = 0 To RawM.Count - 1
-                Dh_i = RawM(i).HorizontalDistance
-                Va_i = RawM(i).VerticalAngle
-                Ht_i = RawM(i).TargetHeight
-
                 If RawM(i).InstrumentPosition = EnumInstrumentPosition.First Then
                     ' Height difference to the ground point: horizontal / tan(zenith angle) minus
                     ' target height. Example: Hd = 10, V = 50 gives tan = 1, so Dh = 10 - Ht.
@@ -386,13 +377,13 @@ Public Class Func
                 ' Each angle is rebuilt with the mean horizontal distance and the first target
                 ' height, so all readings refer to one target height. Atan only gives up to 100
                 ' gon, so a negative height difference is mirrored to 200 - Va.
-                Va(i) = Math.Abs(System.Math.Atan(MeanSd / (Dh(i) + TargetHeigh)) * 200 / System.Math.PI)
-                If Dh(i) + TargetHeigh < 0 Then Va(i) = 200 - Va(i)
+                Va(i) = Math.Abs(System.Math.Atan(MeanSd / (Dh(i) + TargetHeight)) * 200 / System.Math.PI)
+                If Dh(i) + TargetHeight < 0 Then Va(i) = 200 - Va(i)
                 sum_Va = sum_Va + Va(i)
             Next
             sum_Va = sum_Va / RawM.Count
             M_mean.VerticalAngle = sum_Va
-            M_mean.TargetHeight = TargetHeigh
+            M_mean.TargetHeight = TargetHeight
             M_mean.SlopeDistance = MeanSd / (System.Math.Sin(sum_Va * System.Math.PI / 200.0))
         End If
         Return M_mean
@@ -416,32 +407,28 @@ Public Class Func
 
         Dim Res As Measurement
         Dim newHd As Double
-        Dim newVa As Double
-        Dim newHr As Double = 0
 
         Dim NewCords As Cords
-        Dim TempCords As Cords
         Dim Sx As Double
         Dim Sy As Double
         Dim Sz As Double
-        Dim z As Double
 
-        Dim MZM As List(Of Measurement)
-        MZM = New List(Of Measurement)
+        Dim Copies As List(Of Measurement)
+        Copies = New List(Of Measurement)
         ' Clones are worked on so that setting Pnt below leaves the caller's measurements
         ' untouched.
         For i = 0 To RawM.Count - 1
 
-            MZM.Add(RawM(i).Clone)
+            Copies.Add(RawM(i).Clone)
         Next
 
-        For i = 0 To MZM.Count - 1
-            MZM(i).Pnt = CheckPoint(MZM(i))
-            Sx += MZM(i).Pnt.X
-            Sy += MZM(i).Pnt.Y
-            Sz += MZM(i).Pnt.Z
+        For i = 0 To Copies.Count - 1
+            Copies(i).Pnt = CheckPoint(Copies(i))
+            Sx += Copies(i).Pnt.X
+            Sy += Copies(i).Pnt.Y
+            Sz += Copies(i).Pnt.Z
         Next
-        NewCords = New Cords(Sx / MZM.Count, Sy / MZM.Count, Sz / MZM.Count)
+        NewCords = New Cords(Sx / Copies.Count, Sy / Copies.Count, Sz / Copies.Count)
 
 
         Res = New Measurement
@@ -449,19 +436,16 @@ Public Class Func
         Res.Description = RawM(0).Description
         Res.TargetHeight = RawM(0).TargetHeight
         Res.Type = RawM(0).Type
-        z = Math.Atan(NewCords.X / NewCords.Y)
         Res.HorizontalReading = Azimuth(New Cords, NewCords)
-        Res.TargetHeight = MZM(0).TargetHeight
         ' The station is at 0,0, so this is the horizontal distance to the mean point.
         newHd = Distance(0, 0, NewCords.X, NewCords.Y)
-        newVa = Math.Atan(newHd / (NewCords.Z + Res.TargetHeight)) * 200 / System.Math.PI
         Res.SlopeDistance = Math.Sqrt((NewCords.Z + Res.TargetHeight) ^ 2 + newHd ^ 2)
         ' Asin only returns 0..100 gon, so points below the instrument are mirrored to 200 - V on
         ' the next line.
         Res.VerticalAngle = Math.Asin(newHd / Res.SlopeDistance) * 200 / System.Math.PI
         If NewCords.Z < -Res.TargetHeight Then Res.VerticalAngle = 200 - Res.VerticalAngle
-        MZM.Clear()
-        MZM = Nothing
+        Copies.Clear()
+        Copies = Nothing
         Return Res
     End Function
     ''' <summary>
