@@ -287,15 +287,15 @@ Public Class InstrumentSetup
             dx = Math.Sqrt(sumx2 / lc.Count) : dy = Math.Sqrt(sumy2 / lc.Count) : dz = Math.Sqrt(sumz2 / lc.Count)
             sd = Math.Sqrt((dx ^ 2) + (dy ^ 2) + (dz ^ 2))
 
-            Dim B As Boolean
+            Dim Passes As Boolean
             ' Each axis is tested against its own limit. The combined sd(vector) is only
             ' reported, never tested.
-            If dx > MaxDevX Or dy > MaxDevY Or dz > MaxDevZ Then B = False Else B = True
+            If dx > MaxDevX Or dy > MaxDevY Or dz > MaxDevZ Then Passes = False Else Passes = True
             ' A single failing code makes the whole result False. If no code repeats, Result
             ' stays True with no details.
-            If B = False Then R.Result = False
+            If Passes = False Then R.Result = False
             R.ResultMessage = "Check Variance and standard deviation"
-            R.Details.Add("Code: " & kv.Value(0).Code & ControlChars.NewLine & "Passes Test: " & B & ControlChars.NewLine & "sd(x) = " & dx & ControlChars.NewLine & "sd(y) = " & dy & ControlChars.NewLine & "sd(z) = " & dz & ControlChars.NewLine & "sd(vector) = " & sd)
+            R.Details.Add("Code: " & kv.Value(0).Code & ControlChars.NewLine & "Passes Test: " & Passes & ControlChars.NewLine & "sd(x) = " & dx & ControlChars.NewLine & "sd(y) = " & dy & ControlChars.NewLine & "sd(z) = " & dz & ControlChars.NewLine & "sd(vector) = " & sd)
             lc.Clear() : lc = Nothing : cen = Nothing
         Next
         Return R
@@ -330,11 +330,9 @@ Public Class InstrumentSetup
         For Each kv As KeyValuePair(Of String, List(Of Measurement)) In Dc
             If kv.Value.Count = 1 Then M.Add(kv.Value(0)) : Continue For
             If UseResultPoint Then
-                Dim m1 As Measurement = CombineMeasurementsFull(kv.Value)
-                M.Add(m1) : m1 = Nothing
+                M.Add(CombineMeasurementsFull(kv.Value))
             Else
-                Dim m1 As Measurement = Func.CombineMeasurements(kv.Value)
-                M.Add(m1) : m1 = Nothing
+                M.Add(Func.CombineMeasurements(kv.Value))
             End If
         Next
         Dc.Clear() : Dc = Nothing
