@@ -402,54 +402,54 @@ Imports System.Text
     Private Sub CleanAndMerge()
         If M Is Nothing Then Return
         If M.Count = 0 Then Return
-        Dim SortedD As List(Of NetMeasurement)
-        SortedD = New List(Of NetMeasurement)
-        Dim ListX, ListZ, ListY As List(Of NetMeasurement)
-        ListX = New List(Of NetMeasurement)
-        ListZ = New List(Of NetMeasurement)
-        ListY = New List(Of NetMeasurement)
-        Dim LA As List(Of NetMeasurement)
+        Dim Distances As List(Of NetMeasurement)
+        Distances = New List(Of NetMeasurement)
+        Dim Angles, HeightDifferences, Directions As List(Of NetMeasurement)
+        Angles = New List(Of NetMeasurement)
+        HeightDifferences = New List(Of NetMeasurement)
+        Directions = New List(Of NetMeasurement)
+        Dim Merged As List(Of NetMeasurement)
         Dim i As Integer
         For i = 0 To M.Count - 1
-            If (M(i).Type = EnumNetMeasurement.Angle) Then ListX.Add(M(i))
-            If (M(i).Type = EnumNetMeasurement.Dh) Then ListZ.Add(M(i))
-            If (M(i).Type = EnumNetMeasurement.Distance) Then SortedD.Add(M(i))
-            If (M(i).Type = EnumNetMeasurement.Direction) Then ListY.Add(M(i))
+            If (M(i).Type = EnumNetMeasurement.Angle) Then Angles.Add(M(i))
+            If (M(i).Type = EnumNetMeasurement.Dh) Then HeightDifferences.Add(M(i))
+            If (M(i).Type = EnumNetMeasurement.Distance) Then Distances.Add(M(i))
+            If (M(i).Type = EnumNetMeasurement.Direction) Then Directions.Add(M(i))
         Next
         M.Clear()
         M = Nothing
         M = New List(Of NetMeasurement)
         ' Each merge result is copied into M before its input list is cleared, because a merge may
         ' return that same list.
-        LA = MergeDistances(SortedD)
-        For i = 0 To LA.Count - 1
-            Me.AddNetMeasurement(LA(i))
+        Merged = MergeDistances(Distances)
+        For i = 0 To Merged.Count - 1
+            Me.AddNetMeasurement(Merged(i))
         Next
-        SortedD.Clear()
-        SortedD = Nothing
-        LA.Clear()
-        LA = Nothing
-        LA = MergeDH(ListZ)
-        For i = 0 To LA.Count - 1
-            Me.AddNetMeasurement(LA(i))
+        Distances.Clear()
+        Distances = Nothing
+        Merged.Clear()
+        Merged = Nothing
+        Merged = MergeDH(HeightDifferences)
+        For i = 0 To Merged.Count - 1
+            Me.AddNetMeasurement(Merged(i))
         Next
-        ListZ.Clear()
-        ListZ = Nothing
-        LA.Clear()
-        LA = Nothing
-        LA = MergeAngles(ListX)
-        For i = 0 To LA.Count - 1
-            Me.AddNetMeasurement(LA(i))
+        HeightDifferences.Clear()
+        HeightDifferences = Nothing
+        Merged.Clear()
+        Merged = Nothing
+        Merged = MergeAngles(Angles)
+        For i = 0 To Merged.Count - 1
+            Me.AddNetMeasurement(Merged(i))
         Next
-        ListX.Clear()
-        ListX = Nothing
-        LA.Clear()
-        LA = Nothing
-        For i = 0 To ListY.Count - 1
-            Me.AddNetMeasurement(ListY(i))
+        Angles.Clear()
+        Angles = Nothing
+        Merged.Clear()
+        Merged = Nothing
+        For i = 0 To Directions.Count - 1
+            Me.AddNetMeasurement(Directions(i))
         Next
-        ListY.Clear()
-        ListY = Nothing
+        Directions.Clear()
+        Directions = Nothing
     End Sub
     ''' <summary>
     ''' Merges repeated distances of the same line, in either direction, into one averaged
@@ -466,9 +466,9 @@ Imports System.Text
         If (Mdist.Count < 2) Then Return Mdist
         For i = 0 To Mdist.Count - 2
             _Mlist = New List(Of Integer)
-            Dim NOW As Boolean = False
+            Dim AlreadyGrouped As Boolean = False
             If (Mdist(i).Flag) Then
-                NOW = True
+                AlreadyGrouped = True
             Else
                 For j = i + 1 To Mdist.Count - 1
                     If (Mdist(j).Flag) Then Continue For
@@ -487,7 +487,7 @@ Imports System.Text
                     End If
                 Next
             End If
-            If (Not _Mlist Is Nothing AndAlso NOW = False) Then
+            If (Not _Mlist Is Nothing AndAlso AlreadyGrouped = False) Then
                 If (_Mlist.Count = 0) Then
                     _M.Add(Mdist(i))
                     _Mlist = Nothing
@@ -541,9 +541,9 @@ Imports System.Text
         If (Mdist.Count < 2) Then Return Mdist
         For i = 0 To Mdist.Count - 2
             _Mlist = New List(Of Integer)
-            Dim NOW As Boolean = False
+            Dim AlreadyGrouped As Boolean = False
             If (Mdist(i).Flag) Then
-                NOW = True
+                AlreadyGrouped = True
             Else
                 For j = i + 1 To Mdist.Count - 1
                     If (Mdist(j).Flag) Then Continue For
@@ -562,7 +562,7 @@ Imports System.Text
                     End If
                 Next
             End If
-            If (Not _Mlist Is Nothing AndAlso NOW = False) Then
+            If (Not _Mlist Is Nothing AndAlso AlreadyGrouped = False) Then
                 Dim SameDirection As Boolean = False
                 If (_Mlist.Count = 0) Then
                     _M.Add(Mdist(i))
@@ -573,7 +573,6 @@ Imports System.Text
                     Dim Md As Double = 0
                     Dim NM As NetMeasurement
                     Dim c As Integer
-                    Md = 0
                     Md = 0
                     ' Every value in the group is given the sign of _Mlist(0) before averaging.
                     ' For example, +1.20 followed by -1.24 gives -1.22. A zero value adds nothing
@@ -617,9 +616,9 @@ Imports System.Text
         If (Mdist.Count < 2) Then Return Mdist
         For i = 0 To Mdist.Count - 2
             _Mlist = New List(Of Integer)
-            Dim NOW As Boolean = False
+            Dim AlreadyGrouped As Boolean = False
             If (Mdist(i).Flag) Then
-                NOW = True
+                AlreadyGrouped = True
             Else
                 For j = i + 1 To Mdist.Count - 1
                     If (Mdist(j).Flag) Then Continue For
@@ -638,7 +637,7 @@ Imports System.Text
                     End If
                 Next
             End If
-            If (Not _Mlist Is Nothing AndAlso NOW = False) Then
+            If (Not _Mlist Is Nothing AndAlso AlreadyGrouped = False) Then
                 Dim SameDirection As Boolean = False
                 If (_Mlist.Count = 0) Then
                     _M.Add(Mdist(i))
@@ -649,7 +648,6 @@ Imports System.Text
                     Dim Md As Double = 0
                     Dim NM As NetMeasurement
                     Dim c As Integer
-                    Md = 0
                     Md = 0
                     If (Mdist(_Mlist(0)).ObservationValue > 0) Then SameDirection = True Else SameDirection = False
                     For c = 0 To _Mlist.Count - 1
