@@ -116,7 +116,7 @@ Public Class DXFmaker
 
 #End Region
 
-#Region "Rapid Delivery"
+#Region "Writing"
     Private SR As StreamReader
     Private SW As StreamWriter
     Private EntCount As Integer
@@ -167,53 +167,53 @@ Public Class DXFmaker
         If OKFileWrite() = False Then Return False
         If _IsOpenWrite = False Then Return False
 
-        Dim ST As SimText
+        Dim CodeLabel As SimText
         ' Label size scales with TextScale. At the default 250, code text is 0.9 * 250 / 500 =
         ' 0.45 high and height text is 0.75 * 250 / 500 = 0.375 high.
-        Dim Radius As Double = 0.9 * _Scale / 500
-        Dim ITX As SimText
-        Dim ITX_H As Double = 0.75 * _Scale / 500
+        Dim CodeTextHeight As Double = 0.9 * _Scale / 500
+        Dim HeightLabel As SimText
+        Dim HeightTextHeight As Double = 0.75 * _Scale / 500
 
         For Each CC As Cord In CL
             ' A numeric code marks an ordinary point. Any other code is treated as a station and
             ' also gets a circle marker.
             If IsNumeric(CC.Code) Then
                 WriteNodes(CC, _LayerPoint, _ColorPoint)
-                ST = New SimText : ST.InsertionP = New Cord
+                CodeLabel = New SimText : CodeLabel.InsertionP = New Cord
                 ' The code label is nudged up and right by a quarter of its height, 0.1125 at the
                 ' default scale, so it does not cover the point marker.
-                ST.InsertionP.X = CC.X + Radius / 4
-                ST.InsertionP.Y = CC.Y + Radius / 4
-                ST.Caption = CC.Code : ST.TextHeight = Radius
-                WriteTexts(ST, _LayerPoint, _ColorPoint) : ST = Nothing
+                CodeLabel.InsertionP.X = CC.X + CodeTextHeight / 4
+                CodeLabel.InsertionP.Y = CC.Y + CodeTextHeight / 4
+                CodeLabel.Caption = CC.Code : CodeLabel.TextHeight = CodeTextHeight
+                WriteTexts(CodeLabel, _LayerPoint, _ColorPoint) : CodeLabel = Nothing
 
-                ITX = New SimText
-                ITX.InsertionP = New Cord
-                ITX.InsertionP.X = CC.X + Radius / 4
+                HeightLabel = New SimText
+                HeightLabel.InsertionP = New Cord
+                HeightLabel.InsertionP.X = CC.X + CodeTextHeight / 4
                 ' The height label sits 1.2 text heights below the point so it clears the code
                 ' label above. At the default scale that is 0.375 * 6 / 5 = 0.45 below.
-                ITX.InsertionP.Y = CC.Y - ITX_H * 6 / 5
-                ITX.Caption = CC.Z.ToString("0.000") : ITX.TextHeight = ITX_H
-                WriteTexts(ITX, _LayerPnHeight, _ColorPnHeight)
-                ITX = Nothing
+                HeightLabel.InsertionP.Y = CC.Y - HeightTextHeight * 6 / 5
+                HeightLabel.Caption = CC.Z.ToString("0.000") : HeightLabel.TextHeight = HeightTextHeight
+                WriteTexts(HeightLabel, _LayerPnHeight, _ColorPnHeight)
+                HeightLabel = Nothing
 
 
             Else
                 WriteNodes(CC, _LayerStation, _ColorStation)
 
-                ST = New SimText : ST.InsertionP = New Cord
-                ST.InsertionP.X = CC.X + Radius / 4
-                ST.InsertionP.Y = CC.Y + Radius / 4
-                ST.Caption = CC.Code : ST.TextHeight = Radius
-                WriteTexts(ST, _LayerStation, _ColorStation) : ST = Nothing
+                CodeLabel = New SimText : CodeLabel.InsertionP = New Cord
+                CodeLabel.InsertionP.X = CC.X + CodeTextHeight / 4
+                CodeLabel.InsertionP.Y = CC.Y + CodeTextHeight / 4
+                CodeLabel.Caption = CC.Code : CodeLabel.TextHeight = CodeTextHeight
+                WriteTexts(CodeLabel, _LayerStation, _ColorStation) : CodeLabel = Nothing
 
-                ITX = New SimText
-                ITX.InsertionP = New Cord
-                ITX.InsertionP.X = CC.X + Radius / 4
-                ITX.InsertionP.Y = CC.Y - ITX_H * 6 / 5
-                ITX.Caption = CC.Z.ToString("0.000") : ITX.TextHeight = ITX_H
-                WriteTexts(ITX, _LayerStHeight, _ColorStHeight)
-                ITX = Nothing
+                HeightLabel = New SimText
+                HeightLabel.InsertionP = New Cord
+                HeightLabel.InsertionP.X = CC.X + CodeTextHeight / 4
+                HeightLabel.InsertionP.Y = CC.Y - HeightTextHeight * 6 / 5
+                HeightLabel.Caption = CC.Z.ToString("0.000") : HeightLabel.TextHeight = HeightTextHeight
+                WriteTexts(HeightLabel, _LayerStHeight, _ColorStHeight)
+                HeightLabel = Nothing
 
                 WriteICircles(CC, _LayerStation, _ColorStation)
 
