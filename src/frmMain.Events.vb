@@ -337,8 +337,7 @@ Partial Public Class frmMain
             'αποθήκευση
             Select Case cmbSaveFormat.Text
                 Case "Αρχεία κειμένου (Code,X,Y,H)"
-                    Dim moSeq As Boolean = Points.SaveSeq(txtFileNameSave.Text)
-                    If moSeq Then
+                    If Points.SaveSeq(txtFileNameSave.Text) Then
                         'ΟΚ
                     Else
                         MsgBox("Προέκυψε αναπάντεχο σφάλμα κατά την προσπάθεια" & vbCrLf & _
@@ -364,8 +363,7 @@ Partial Public Class frmMain
                         Exit Sub
                     End Try
                 Case "Xml"
-                    Dim moXml As Boolean = Points.SaveXML(txtFileNameSave.Text)
-                    If moXml Then
+                    If Points.SaveXML(txtFileNameSave.Text) Then
                         'ΟΚ
                     Else
                         MsgBox("Προέκυψε αναπάντεχο σφάλμα κατά την προσπάθεια" & vbCrLf & _
@@ -382,9 +380,7 @@ Partial Public Class frmMain
             'Αποθήκευση
             Select Case cmbSaveFormat.Text
                 Case "Raw Data"
-                    Dim AsNikon As Boolean = SaveNikonRawDataFormat()
-
-                    If AsNikon Then
+                    If SaveNikonRawDataFormat() Then
                         'ΟΚ
                     Else
                         MsgBox("Προέκυψε αναπάντεχο σφάλμα κατά την προσπάθεια" & vbCrLf & _
@@ -396,9 +392,7 @@ Partial Public Class frmMain
                     End If
 
                 Case "ΕΞΑΡΤΗΣΗ 4 format"
-                    Dim AsEx4 As Boolean = SaveAsXRTC4Format()
-
-                    If AsEx4 Then
+                    If SaveAsXRTC4Format() Then
                         'ΟΚ
                     Else
                         MsgBox("Προέκυψε αναπάντεχο σφάλμα κατά την προσπάθεια" & vbCrLf & _
@@ -410,9 +404,7 @@ Partial Public Class frmMain
                     End If
 
                 Case "Raw Data Xml"
-                    Dim AsXml = SaveMeasurementsAsXML()
-
-                    If AsXml Then
+                    If SaveMeasurementsAsXML() Then
                         'ΟΚ
                     Else
                         MsgBox("Προέκυψε αναπάντεχο σφάλμα κατά την προσπάθεια" & vbCrLf & _
@@ -701,9 +693,8 @@ Partial Public Class frmMain
 
         Dim i As Integer
         Dim BufferCh As String = String.Empty
-        Dim MyLst As New List(Of String)
-        Dim MyStr As String
-        Dim MyStr2 As String
+        Dim CleanedLines As New List(Of String)
+        Dim CleanedLine As String
         Dim strSplit As String()
 
         For i = 0 To TSReader.Count - 1
@@ -713,23 +704,20 @@ Partial Public Class frmMain
             ' TSReader after this cleanup, so this check must run before them.
             If Char.IsControl(BufferCh(0)) Then
                 If BufferCh(0) <> vbLf Then
-                    MyStr = BufferCh.Substring(1)
-                    BufferCh = Nothing
-                    BufferCh = MyStr
-                    MyStr = Nothing
+                    BufferCh = BufferCh.Substring(1)
                 End If
             End If
-            MyLst.Add(BufferCh)
+            CleanedLines.Add(BufferCh)
         Next
 
         ' TSReader is replaced by a new list holding the cleaned lines. This happens before the
         ' shape check, so SaveRaw after a failed check writes the cleaned lines.
         TSReader = Nothing
         TSReader = New List(Of String)
-        For Each MyStr2 In MyLst
-            TSReader.Add(MyStr2)
+        For Each CleanedLine In CleanedLines
+            TSReader.Add(CleanedLine)
         Next
-        MyLst = Nothing
+        CleanedLines = Nothing
 
         ' Only the first line is checked, by its comma-separated field count. Coordinates need at
         ' least three fields and measurements at most three. So "P1,100.0,200.0,50.0" (four
@@ -758,9 +746,7 @@ Partial Public Class frmMain
     ''' The result replaces MyFieldJob from any earlier conversion.
     ''' </summary>
     Private Sub PARSE_MEASUREMENTS()
-        Dim Myformatter As New NikonRawFormat2
-        MyFieldJob = Myformatter.Convert(TSReader)
-        Myformatter = Nothing
+        MyFieldJob = New NikonRawFormat2().Convert(TSReader)
     End Sub
 
     ''' <summary>
@@ -770,9 +756,7 @@ Partial Public Class frmMain
         Points = Nothing
         Points = New CordList
         For Each str As String In TSReader
-            Dim p As New Cord(str)
-            Points.Add(p)
-            p = Nothing
+            Points.Add(New Cord(str))
         Next
     End Sub
 

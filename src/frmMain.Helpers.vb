@@ -29,13 +29,12 @@ Partial Public Class frmMain
     End Sub
     Private Sub AddComPorts()
         Dim port As String
-        Dim sPorti As String = ""
+        Dim Suggested As String = ""
         Dim i As Integer, j As Integer
-        Dim com As String
-        Dim s As List(Of String) = New List(Of String)
+        Dim Detected As List(Of String) = New List(Of String)
         For Each port In SerialPort.GetPortNames()
 
-            s.Add(port)
+            Detected.Add(port)
         Next
 
         cboPort.Items.Clear()
@@ -48,24 +47,23 @@ Partial Public Class frmMain
             cboPort.Items.Add("COM" & i.ToString)
         Next
 
-        If s.Count > 0 Then
-            cboPort.SelectedItem = s(0)
-            For j = 0 To s.Count - 1
-                sPorti = sPorti & s(j) & ","
+        If Detected.Count > 0 Then
+            cboPort.SelectedItem = Detected(0)
+            For j = 0 To Detected.Count - 1
+                Suggested = Suggested & Detected(j) & ","
             Next
         Else
             cboPort.SelectedItem = "COM0"
         End If
 
 
-        'Set correct values for current (existing) thingStuff!
-        If sPorti.Trim <> "" Then
+        'Set correct values for current (existing) ports!
+        If Suggested.Trim <> "" Then
             ' This drops the trailing comma left by the loop, so "COM1,COM3," is shown as
             ' "COM1,COM3".
-            If sPorti.Substring(sPorti.Length - 1, 1) = "," Then
+            If Suggested.Substring(Suggested.Length - 1, 1) = "," Then
 
-                com = Mid(sPorti, 1, sPorti.Length - 1)
-                sPorti = com
+                Suggested = Mid(Suggested, 1, Suggested.Length - 1)
             End If
         End If
         ' Keep "None" first. The settings routines map index 0 to Handshake.None and any other
@@ -74,7 +72,7 @@ Partial Public Class frmMain
         cboHand.Items.Add("XOnXOff")
 
 
-        lblTestPort.Text = "Προτεινόμενες θύρες: " & sPorti
+        lblTestPort.Text = "Προτεινόμενες θύρες: " & Suggested
         lblTestPort.Visible = True
 
     End Sub
@@ -206,9 +204,7 @@ Partial Public Class frmMain
         End If
     End Sub
     Private Sub UpdateCounter(ByVal l As Control, ByVal ix As String)
-        ' The control must be a Label, otherwise the cast throws InvalidCastException after the
-        ' colour has already changed.
-        l.ForeColor = Color.ForestGreen : CType(l, Label).Text = ix
+        l.ForeColor = Color.ForestGreen : l.Text = ix
     End Sub
     Private Sub ControlTurnVisibility(ByVal l As Control, ByVal vis As Boolean)
         l.Visible = vis
@@ -230,21 +226,18 @@ Partial Public Class frmMain
             Dim txt As String = My.Computer.FileSystem.ReadAllText(fn)
             ' Split may leave empty or whitespace-only pieces around each line break, so blank
             ' pieces are skipped below rather than parsed as a Cord.
-            Dim Array() As String = txt.Split(ControlChars.CrLf)
-            Dim pointCord As Cord
+            Dim Lines() As String = txt.Split(ControlChars.CrLf)
             ' Points is replaced before parsing. If a line fails, the method returns False and
             ' Points keeps only the points parsed before that line.
             Points = Nothing
             Points = New CordList  ' Instantiate the POINTS to be listed
-            For Each usefull As String In Array
+            For Each line As String In Lines
 
-                If usefull.Trim = "" Then
+                If line.Trim = "" Then
                     Continue For
                 End If
 
-                pointCord = New Cord(usefull)
-                Points.Add(pointCord)
-                pointCord = Nothing
+                Points.Add(New Cord(line))
             Next
         Catch ex As Exception
             Return False
@@ -261,15 +254,15 @@ Partial Public Class frmMain
         ' SaveNikonRawDataFormat then returns False instead of writing.
         TSReader = New List(Of String)
         Dim txt As String
-        Dim Array() As String
+        Dim Lines() As String
         Dim i As Int32
         Try
             txt = My.Computer.FileSystem.ReadAllText(FromFileRawToConvert)
-            Array = txt.Split(New String() {ControlChars.CrLf, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
-            For i = 0 To Array.Count - 1
+            Lines = txt.Split(New String() {ControlChars.CrLf, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+            For i = 0 To Lines.Count - 1
                 ' Lines may end in CR LF, CR or LF. Empty lines are dropped, as SaveRaw drops them,
                 ' since CheckDataValidity reads the first character of every line.
-                TSReader.Add(Array(i))
+                TSReader.Add(Lines(i))
             Next
 
         Catch ex As Exception
