@@ -38,8 +38,7 @@ Public Class Read
                 Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
                     ' Only malformed lines are turned into this generic error, and the parser's
                     ' line details are not kept.
-                    Dim msg As New Exception("Invalid File Format.")
-                    Throw msg
+                    Throw New Exception("Invalid File Format.")
                 End Try
             End While
         End Using
@@ -93,9 +92,7 @@ Public Class Read
     End Structure
 
     Private Shared Function KeyCode(ByVal m As TXMFormat) As String
-        Dim rtn As String = String.Empty
-        rtn = m.ST & "," & m.BS & "," & m.IH
-        Return rtn
+        Return m.ST & "," & m.BS & "," & m.IH
     End Function
 
 #End Region
@@ -122,8 +119,7 @@ Public Class Read
                     LSCoords.Add(s)
                     s = Nothing
                 Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
-                    Dim msg As New Exception("Invalid File Format.")
-                    Throw msg
+                    Throw New Exception("Invalid File Format.")
                 End Try
             End While
         End Using
