@@ -446,11 +446,11 @@ Imports System.Globalization
                         cL = kvp.Value(s).Length
                         If Mid(ISetup(ins).M(t).Code, 1, cL) = kvp.Value(s).ToUpper.Trim Then
                             ISetup(ins).M(t).Type = kvp.Key
-                            GoTo EndZero
+                            GoTo NextMeasurement
                         End If
                     Next
                 Next
-EndZero:
+NextMeasurement:
             Next
         Next
     End Sub
@@ -460,18 +460,16 @@ EndZero:
         If KnownPoints Is Nothing Then Exit Sub
         Dim i As Integer
         Dim in2 As Integer = 0
-        Dim TotalSolved As Integer = 0
+        Dim TotalMeasurements As Integer = 0
         Dim SolvedNow As Integer = 0
         Dim SolvedBefore As Integer = -1
         Dim bChange As Boolean = False
         Dim bStalled As Boolean = False
         Dim tempL As List(Of SCords)
         For i = 0 To ISetup.Count - 1
-            TotalSolved = TotalSolved + ISetup(i).Count
+            TotalMeasurements = TotalMeasurements + ISetup(i).Count
         Next
-        i = 0
-        While SolvedNow < TotalSolved
-            i += 1
+        While SolvedNow < TotalMeasurements
             For in1 As Integer = 0 To ISetup.Count - 1
                 ISetup(in1).Solve()
                 tempL = ISetup(in1).GetResultPoints()
