@@ -133,7 +133,6 @@ Public Class NikonRawFormat2
         ' yields no setups.
         If Setup IsNot Nothing Then
             Prj.Setups.Add(Setup)
-            Setup = Nothing : Setup = New Spectra.InstrumentSetup
         End If
 
         Csp = Nothing : LinesArr = Nothing 'Pass the Garbage Collector
@@ -263,7 +262,6 @@ Public Class NikonRawFormat2
         Next
         If Setup IsNot Nothing Then
             Prj.Setups.Add(Setup)
-            Setup = Nothing : Setup = New Spectra.InstrumentSetup
         End If
 
         Csp = Nothing : LinesArr = Nothing 'Pass the Garbage Collector
