@@ -16,9 +16,6 @@ Public Class Func
             ' the right quadrant.
             K = System.Math.Atan(dX / dy)
             o = System.Math.Abs(K * 200 / System.Math.PI)
-            If dX > 0 And dy > 0 Then
-                o = o
-            End If
             If dX > 0 And dy < 0 Then
                 o = 200 - o
             End If
@@ -48,9 +45,6 @@ Public Class Func
 
             K = System.Math.Atan(dX / dy)
             o = System.Math.Abs(K * 200 / System.Math.PI)
-            If dX > 0 And dy > 0 Then
-                o = o
-            End If
             If dX > 0 And dy < 0 Then
                 o = 200 - o
             End If
@@ -79,9 +73,6 @@ Public Class Func
 
             K = System.Math.Atan(dX / dy)
             o = System.Math.Abs(K * 200 / System.Math.PI)
-            If dX > 0 And dy > 0 Then
-                o = o
-            End If
             If dX > 0 And dy < 0 Then
                 o = 200 - o
             End If
@@ -110,9 +101,6 @@ Public Class Func
 
             K = System.Math.Atan(dX / dy)
             o = System.Math.Abs(K * 200 / System.Math.PI)
-            If dX > 0 And dy > 0 Then
-                o = o
-            End If
             If dX > 0 And dy < 0 Then
                 o = 200 - o
             End If
