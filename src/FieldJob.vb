@@ -546,8 +546,8 @@ NextMeasurement:
         Next
         For Each IS1 As InstrumentSetup In If(Setups, New List(Of InstrumentSetup))
             ' An unresolved station or orientation is written under the code it asks for.
-            Dim stname As Object = If(IS1.Station IsNot Nothing, IS1.Station.Code, IS1._NeededStationCode)
-            Dim orname As Object = If(IS1.Orientation IsNot Nothing, IS1.Orientation.Code, IS1._NeededOrientationCode)
+            Dim stname As String = If(IS1.Station IsNot Nothing, IS1.Station.Code, IS1._NeededStationCode)
+            Dim orname As String = If(IS1.Orientation IsNot Nothing, IS1.Orientation.Code, IS1._NeededOrientationCode)
             Dim orH As Double = IS1.InstrumentHeight
             firstRX = 0
             If IS1.BackSightMeasurement IsNot Nothing Then
