@@ -140,7 +140,7 @@ Public Class NikonRawFormat2
             ' This replaces the code-only placeholders with the known point objects, so a
             ' setup and the known point list share one instance per code. A code with no known
             ' point keeps a placeholder that holds only the code.
-            For Each ISetup As Spectra.InstrumentSetup In Prj.Setups
+            For Each ISetup As Spectra.InstrumentSetup In .Setups
                 If KnownPoints.ContainsKey(ISetup.Station.Code) Then
                     ISetup.Station = KnownPoints(ISetup.Station.Code)
                 End If
